@@ -1,7 +1,7 @@
 Imports System.Text
 Imports Business.Master
 Imports Business.Master.TO
-Imports Util
+Imports Business.Util
 
 Namespace Business.Invoice.TO
     ''' <summary>

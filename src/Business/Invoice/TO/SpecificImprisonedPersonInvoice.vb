@@ -1,7 +1,7 @@
 Imports Business.Invoice.TO
 Imports Business.Master.TO
 Imports Business.ControlMaster.TO
-Imports Util.Resource
+Imports Business.Util.Resource
 
 Namespace Business.Invoice.TO
 
