@@ -20,11 +20,11 @@ Public Class SearchConfiguration
     '中山間地域等提供加算
     Private areaivision As String = ""
 
-    '職員の欠員による減算
-    Private sybsgsn As String = ""
+    '職員の欠員による減算("0"はなし)
+    Private sybsgsn As String = "0"
 
-    '同一建物減算
-    Private smbldgsn As String = ""
+    '同一建物減算("0"はなし)
+    Private smbldgsn As String = "0"
 
     '感染症対応
     Private kansenTiaou As String = ""

@@ -1,0 +1,81 @@
+''' <summary>
+''' Builds the input of a claim as a caller does: a user with the ledger records of 202404,
+''' care services (master rows) and detail lines. The login office of the shipped data is
+''' 1310100001 (area grade 2級地: kind 11 is 11.12 yen a unit, kind 15 is 10.72).
+''' </summary>
+Public Module TestData
+
+    Public Const Ym As String = "202404"
+
+    ''' <summary>A user in care level 要介護1 (21) from 2023-04 with one insurance at the given rate.</summary>
+    Public Function NewUser(Optional ByVal benefitRate As Short = 90, Optional ByVal lifeInsurance As Boolean = False) As User
+        Dim user As New User
+        user.SetName("山田 太郎")
+        user.SetHurigana("ヤマダ タロウ")
+        user.SetInsuredNo("0000012345")
+        user.SetInsuranceNo("131011")
+        user.SetBirthDay("19400101")
+        user.SetMan(True)
+        user.SetLifeInsurance(lifeInsurance)
+        user.AddUserCareState(New UserCareState("20230401", "", "21"))
+        Dim insurance As New UserInsurance
+        insurance.SetStartDate("20230401")
+        insurance.SetBenefitRate(benefitRate)
+        user.AddUserInsurance(insurance)
+        Return user
+    End Function
+
+    ''' <summary>Gives the user a public expense of the law number that covers the detail lines of the kinds.</summary>
+    Public Sub AddUserPublicExpense(ByVal user As User, ByVal lawNo As String, ByVal ParamArray kinds() As String)
+        Dim publicExpense As New PublicExpense
+        publicExpense.SetLawNo(lawNo)
+        For Each kind As String In kinds
+            Dim service As New PublicExpenseService
+            service.SetServiceKindCode(kind)
+            service.SetDetails(True)
+            publicExpense.GetPublicExpenseServices().Add(service)
+        Next
+        Dim userPublicExpense As New UserPublicExpense
+        userPublicExpense.SetStartDate("20230401")
+        userPublicExpense.SetPublicExpense(publicExpense)
+        user.AddUserPublicExpense(userPublicExpense)
+    End Sub
+
+    ''' <summary>A claim's basic information for the user in 202404 on the given form.</summary>
+    Public Function NewBasic(ByVal user As User, Optional ByVal styleNo As String = "04") As BasicInfo
+        Dim basic As New BasicInfo(user, Ym, styleNo)
+        basic.SetStyleNo(styleNo)
+        Return basic
+    End Function
+
+    ''' <summary>A service master row: limit-managed (supply type 1) and counted as a service day (2).</summary>
+    Public Function NewCareService(ByVal kind As String, ByVal item As String, Optional ByVal unitage As Integer = 0) As CareService
+        Dim service As New CareService
+        service.SetServiceKindCode(kind)
+        service.SetServiceItemCode(item)
+        service.SetUnitage(unitage)
+        service.SetUnitageType("01")
+        service.SetCalcUnit("01")
+        service.SetTerminalCareSystem("2")
+        service.GetControlConfiguration().SetSupplyLimitType("1")
+        service.GetControlConfiguration().SetServiceDayType("2")
+        Return service
+    End Function
+
+    ''' <summary>A detail line of the service: count × unitage units at the benefit rate.</summary>
+    Public Function NewDetail(ByVal service As CareService, ByVal unitage As Integer, Optional ByVal count As Short = 1,
+                              Optional ByVal benefitRate As Integer = 90, Optional ByVal userCost As Integer = 0) As DetailInfo
+        Dim detail As New DetailInfo
+        detail.SetServiceKindCode(service.GetServiceKindCode())
+        detail.SetServiceItemCode(service.GetServiceItemCode())
+        detail.SetCareService(service)
+        detail.SetUnitage(unitage)
+        detail.SetServiceCount(count)
+        detail.SetServiceUnitage(unitage * count)
+        detail.SetBenefitRate(benefitRate)
+        detail.SetUserCost(userCost)
+        detail.SetUserAddress("000000")
+        Return detail
+    End Function
+
+End Module
