@@ -251,6 +251,7 @@ Namespace Business.Invoice.TO
         Public Function Clone() As Object Implements System.ICloneable.Clone
             Dim cloneDetail As New SpecificImprisonedPersonDetail
             cloneDetail.SetRecordSeqNo(Me.recordSeqNo)
+            cloneDetail.SetServiceKindCode(Me.serviceKindCode)
             cloneDetail.SetServiceItemCode(Me.serviceItemCode)
             cloneDetail.SetCostUnitPrice(Me.costUnitPrice)
             cloneDetail.SetAmountLoadLimit(Me.amountLoadLimit)
