@@ -583,7 +583,7 @@ Namespace Business.Benefit.TO
         Private recapitulation As String = String.Empty
         Public Sub New()
         End Sub
-        Public Function GetRecapitulation() As String
+        Public Overrides Function GetRecapitulation() As String
             Return recapitulation
         End Function
         Public Sub SetRecapitulation(ByVal recapitulation As String)

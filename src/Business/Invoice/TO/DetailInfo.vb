@@ -238,7 +238,7 @@ Namespace Business.Invoice.TO
         ''' </summary>
         ''' <returns>算定項目(連結項目)</returns>
         ''' <remarks></remarks>
-        Public Function GetRecapitulation() As String
+        Public Overridable Function GetRecapitulation() As String
 
             ' Empty parts are skipped and the rest are joined with "/", so there is no leading or
             ' doubled slash. careService must be set, and no recapitulation field may be Nothing,
