@@ -171,7 +171,6 @@ Namespace Business.Invoice
             totalInfo.SetSSHokensyaCD(detail.GetUserAddress)
 
             totalInfo.SetBenefitRate(detail.GetBenefitRate)
-            totalInfo.SetUserWeightedAmount(detail.GetUserCost)
             totalInfo.SetTaminaru(True)
             totalInfo.SetJitunisu(True)
             ' Both flags start True and are cleared unless the terminal care system is "2". The

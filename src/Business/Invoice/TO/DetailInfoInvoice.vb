@@ -4030,8 +4030,8 @@ JumpCase:
 
         Dim list As IList = New ArrayList
         Dim count As Integer = Me.detailList.Count - 1
-        ' Items whose user address is 000000 go to the print list, and GetResidenceList returns
-        ' exactly the other items.
+        ' Items whose user address is 000000 or empty (no office, as in GetRecordKindCode) go to
+        ' the print list, and GetResidenceList returns exactly the other items.
         For i As Integer = 0 To count
             Dim detail As DetailInfo = CType(CType(Me.detailList.GetByIndex(i), DetailInfo).Clone(), DetailInfo)
             ' 保険者番号＝“000000”の明細
@@ -4051,8 +4051,8 @@ JumpCase:
 
         Dim detailList As IList = New ArrayList
 
-        ' The complement of GetPrintDetailInfoList: every item whose user address is not 000000,
-        ' as Clone results.
+        ' The complement of GetPrintDetailInfoList: every item whose user address is neither
+        ' 000000 nor empty, as Clone results.
         For i As Integer = 0 To Me.detailList.Count - 1
             Dim detail As DetailInfo = CType(CType(Me.detailList.GetByIndex(i), DetailInfo).Clone(), DetailInfo)
             '保険者番号が〔000000〕ではないレコードを取得する
@@ -4084,12 +4084,13 @@ JumpCase:
     ''' <param name="basic">基本情報</param>
     ''' <remarks></remarks>
     Private Sub StDetailFormate(ByVal basic As BasicInfo)
-        ' Styles 03, 14 and 27 only. Each item first gets its area unit price. Then every item of
-        ' a kind that has a satellite item is given one common unitPrice for that kind, seeded
-        ' from the first item of the kind.
+        ' The nested styles 03, 14, 27 and 28 only. Each item first gets its area unit price. Then
+        ' every item of a kind that has a satellite item is given one common unitPrice for that
+        ' kind, seeded from the first item of the kind and raised by a later item that has the
+        ' lowest item code seen so far and a higher price.
         If basic.GetStyleNo().Equals("03") OrElse _
             basic.GetStyleNo().Equals("14") OrElse _
-            basic.GetStyleNo().Equals("27") Then
+            basic.GetStyleNo().Equals("27") OrElse basic.GetStyleNo().Equals("28") Then
 
             Dim idSat As New ArrayList
             Dim totalList_wk1 As New TotalInfo
@@ -4124,10 +4125,10 @@ JumpCase:
                             If String.IsNullOrEmpty(sicVal) Then
                                 unitPrice = detail.GetUnitPrice()
                                 sicVal = detail.GetServiceItemCode()
-                            ElseIf detail.GetServiceKindCode() < sicVal Then
+                            ElseIf detail.GetServiceItemCode() < sicVal Then
                                 sicVal = detail.GetServiceItemCode()
                             Else
-                                If detail.GetServiceKindCode().Equals(sicVal) AndAlso _
+                                If detail.GetServiceItemCode().Equals(sicVal) AndAlso _
                                     unitPrice < detail.GetUnitPrice() Then
                                     unitPrice = detail.GetUnitPrice()
                                 End If

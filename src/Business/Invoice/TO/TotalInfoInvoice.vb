@@ -87,8 +87,8 @@ Namespace Business.Invoice.TO
                 '総合事業から呼び出されたときは，サービス種類単位
                 keyList = New ArrayList()
                 sokey = total.GetServiceKindCode()
-                ' Kinds A4, A8, AA, AC and AE are keyed by kind code plus unit price, so one kind
-                ' can hold several entries, one per unit price.
+                ' Kinds A4, A8, AA, AC and AE are looked up under the second-group key that
+                ' AddSOTotal stores; they differ from the other kinds in how the sums are spread.
                 If sokey = "A4" _
                     OrElse sokey = "A8" _
                     OrElse sokey = "AA" _
@@ -101,7 +101,7 @@ Namespace Business.Invoice.TO
                         keyList.Add(key.ToString())
                     Next
 
-                    temttlkey = total.GetServiceKindCode() & total.GetUnitPrice
+                    temttlkey = JutokuInfoProcessor.GetSecondGroupKeyTotalInfo(total)
                     temttl = CType(totalList(temttlkey), TotalInfo)
 
                     ' Limit-managed units are merged only when the incoming total has no
@@ -241,12 +241,13 @@ Namespace Business.Invoice.TO
                         If listKey.Substring(0, 2) = totalInfoGroupKey.Substring(0, 2) Then
                             tempUnitageTotalInfo.SetInsuranceAmountClaimed(CType(totalList(listKey), TotalInfo).GetInsuranceAmountClaimed() + tempUnitageTotalInfo.GetInsuranceAmountClaimed())
                             tempUnitageTotalInfo.SetInsuranceUserWeightedAmount(CType(totalList(listKey), TotalInfo).GetInsuranceUserWeightedAmount() + tempUnitageTotalInfo.GetInsuranceUserWeightedAmount())
-
-                            CType(totalList(totalInfoGroupKey), TotalInfo).SetInsuranceAmountClaimed(tempUnitageTotalInfo.GetInsuranceAmountClaimed)
-
-                            CType(totalList(totalInfoGroupKey), TotalInfo).SetInsuranceUserWeightedAmount(tempUnitageTotalInfo.GetInsuranceUserWeightedAmount)
                         End If
                     Next
+
+                    ' Written after the loop, so the entry's own amounts are summed before they are replaced.
+                    CType(totalList(totalInfoGroupKey), TotalInfo).SetInsuranceAmountClaimed(tempUnitageTotalInfo.GetInsuranceAmountClaimed)
+
+                    CType(totalList(totalInfoGroupKey), TotalInfo).SetInsuranceUserWeightedAmount(tempUnitageTotalInfo.GetInsuranceUserWeightedAmount)
 
                     '総合事業
                     Return CType(CType(totalList(totalInfoGroupKey), TotalInfo).Clone(), TotalInfo)
@@ -391,7 +392,7 @@ Namespace Business.Invoice.TO
                         For Each rowKey As String In Me.totalList.Keys
                             If rowKey.Substring(0, 2) = total.GetServiceKindCode.Substring(0, 2) Then
                                 afterTotalInfo.SetTotalUnitage(CType(Me.totalList(rowKey), TotalInfo).GetTotalUnitage + afterTotalInfo.GetTotalUnitage)
-                                afterTotalInfo.SetUnitsLimitAmountManagement(CType(Me.totalList(rowKey), TotalInfo).GetOneUnitsLimitAmountManagement + afterTotalInfo.GetOneUnitsLimitAmountManagement)
+                                afterTotalInfo.SetOneUnitsLimitAmountManagement(CType(Me.totalList(rowKey), TotalInfo).GetOneUnitsLimitAmountManagement + afterTotalInfo.GetOneUnitsLimitAmountManagement)
                                 afterTotalInfo.SetInsuranceAmountClaimed(CType(Me.totalList(rowKey), TotalInfo).GetInsuranceAmountClaimed + afterTotalInfo.GetInsuranceAmountClaimed)
                                 afterTotalInfo.SetInsuranceUserWeightedAmount(CType(Me.totalList(rowKey), TotalInfo).GetInsuranceUserWeightedAmount + afterTotalInfo.GetInsuranceUserWeightedAmount)
                             End If
@@ -435,7 +436,7 @@ Namespace Business.Invoice.TO
                         For Each rowKey As String In Me.totalList.Keys
                             If rowKey.Substring(0, 2) = total.GetServiceKindCode.Substring(0, 2) Then
                                 afterTotalInfo.SetTotalUnitage(CType(Me.totalList(rowKey), TotalInfo).GetTotalUnitage + afterTotalInfo.GetTotalUnitage)
-                                afterTotalInfo.SetUnitsLimitAmountManagement(CType(Me.totalList(rowKey), TotalInfo).GetOneUnitsLimitAmountManagement + afterTotalInfo.GetOneUnitsLimitAmountManagement)
+                                afterTotalInfo.SetUnitsLimitAmountManagement(CType(Me.totalList(rowKey), TotalInfo).GetOneUnitsLimitAmountManagement + afterTotalInfo.GetUnitsLimitAmountManagement)
                                 afterTotalInfo.SetInsuranceAmountClaimed(CType(Me.totalList(rowKey), TotalInfo).GetInsuranceAmountClaimed + afterTotalInfo.GetInsuranceAmountClaimed)
                                 afterTotalInfo.SetInsuranceUserWeightedAmount(CType(Me.totalList(rowKey), TotalInfo).GetInsuranceUserWeightedAmount + afterTotalInfo.GetInsuranceUserWeightedAmount)
                             End If
