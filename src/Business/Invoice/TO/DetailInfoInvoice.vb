@@ -4035,7 +4035,7 @@ JumpCase:
         For i As Integer = 0 To count
             Dim detail As DetailInfo = CType(CType(Me.detailList.GetByIndex(i), DetailInfo).Clone(), DetailInfo)
             ' 保険者番号＝“000000”の明細
-            If detail.GetUserAddress().Equals("000000") Then
+            If detail.GetUserAddress().Equals("000000") OrElse detail.GetUserAddress().Equals(String.Empty) Then
                 list.Add(detail)
             End If
         Next
@@ -4056,7 +4056,7 @@ JumpCase:
         For i As Integer = 0 To Me.detailList.Count - 1
             Dim detail As DetailInfo = CType(CType(Me.detailList.GetByIndex(i), DetailInfo).Clone(), DetailInfo)
             '保険者番号が〔000000〕ではないレコードを取得する
-            If Not detail.GetUserAddress.Equals("000000") Then
+            If Not (detail.GetUserAddress.Equals("000000") OrElse detail.GetUserAddress.Equals(String.Empty)) Then
                 detailList.Add(detail)
             End If
         Next
