@@ -351,7 +351,7 @@ Namespace Business.Invoice
                 End If
             Else
                 ' The unit price is held in hundredths. Example: price 1072 at benefit rate 90
-                ' gives 10.72 * 10 / 100 = 0.1072.
+                ' gives 10.72 * 10 / 100 = 1.072.
                 returnPrice = total.GetUnitPrice / 100 * (100 - total.GetBenefitRate) / 100
             End If
             Return returnPrice

@@ -1117,7 +1117,6 @@ Public Class DetailInfoInvoice
                                 total.SetServiceKindCode(detail.GetServiceKindCode())
                                 total.SetSSHokensyaCD(detail.GetUserAddress())
                                 total.SetBenefitRate(detail.GetBenefitRate())
-                                total.SetBenefitRate(detail.GetUserCost())
 
                                 '端末利用の有無をもとに端末連動, 実日数のセットを行う。
                                 total.SetTaminaru(True)

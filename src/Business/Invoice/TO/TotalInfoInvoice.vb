@@ -1019,9 +1019,9 @@ Namespace Business.Invoice.TO
 
                     For Each subCalc As TotalInfo In orderTotalInfoList
 
-                        clone.UnitsLimitAmountOver(subCalc, total, total.GetPlanUnits, salableUnitage)
-
                         subCalc.SetSummaryPattern(total.GetSummaryPattern)
+
+                        clone.UnitsLimitAmountOver(subCalc, total, total.GetPlanUnits, salableUnitage)
 
                         subCalc.SetServiceDays(total.GetServiceDays)
 
@@ -1777,7 +1777,7 @@ Namespace Business.Invoice.TO
                         microTotalInfo.SetUserWeightedAmount( _
                         microTotalInfo.GetUserWeightedAmount() + serviceItem.GetUserCost() _
                         )
-                        microTotalInfo.SetInsuranceUserWeightedAmount(microTotalInfo.GetInsuranceAmountClaimed() + serviceItem.GetUserCost() * serviceItem.GetServiceCount())
+                        microTotalInfo.SetInsuranceUserWeightedAmount(microTotalInfo.GetInsuranceUserWeightedAmount() + serviceItem.GetUserCost() * serviceItem.GetServiceCount())
                         microTotalInfo.SetPublicExpenseCount(microTotalInfo.GetPublicExpenseCount(1) + serviceItem.GetPublicExpenseCount(1), 1)
                         microTotalInfo.SetPublicExpenseCount(microTotalInfo.GetPublicExpenseCount(2) + serviceItem.GetPublicExpenseCount(2), 2)
                         microTotalInfo.SetPublicExpenseCount(microTotalInfo.GetPublicExpenseCount(3) + serviceItem.GetPublicExpenseCount(3), 3)
@@ -1801,7 +1801,7 @@ Namespace Business.Invoice.TO
                     '請求金額の累計
                     totalAmountClaimed = totalAmountClaimed + Math.Floor(microTotalInfo.GetTotalUnitage * microTotalInfo.GetUnitPrice / 100)
                     '公費自動計算
-                    SetPublicExpense(microTotalInfo, totalAmountClaimed, summaryPattern, overflowUnitCount, serviceKindObj.GetServiceKindCode())
+                    SetPublicExpense(microTotalInfo, Math.Floor(microTotalInfo.GetTotalUnitage * microTotalInfo.GetUnitPrice / 100), summaryPattern, overflowUnitCount, serviceKindObj.GetServiceKindCode())
 
                     ' Each micro total is folded into its group, and each group into the
                     ' service-kind total, so the service-kind figures come entirely from the
