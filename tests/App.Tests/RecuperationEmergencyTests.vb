@@ -1,16 +1,6 @@
 ''' <summary>Job 11: 緊急時施設療養費 (record 03), its pages, CSV and CalcTotal mode 1.</summary>
 Public Class RecuperationEmergencyTests
 
-    ''' <summary>A kind 51 claim (10.72 yen) of one 800-unit line, after CalcDetail and CalcTotal mode 0.</summary>
-    Private Shared Function FacilityClaim(basic As BasicInfo, inv As DetailInfoInvoice) As TotalInfo
-        basic.SetServiceDays(8)
-        inv.AddDetail(NewDetail(NewCareService("51", "1111", 800), 800), basic, True)
-        Dim t As TotalInfo = CType(inv.CalcDetail(basic)(0), TotalInfo)
-        t.SetPlanUnits(16765)
-        Return inv.CalcTotal(t, basic, 0, Nothing, Nothing, Nothing,
-                             inv.GetDetailForSyoguksn("51"), inv.GetDetailForTokuteiSyoguksn("51"), inv.GetDetailForBaseUpksn("51"))
-    End Function
-
     Private Shared Function Record(total As Long, pe1Units As Long) As RecuperationEmergencyInvoice
         Dim r As New RecuperationEmergency
         r.SetTreatmentEmergencyTotal(total)

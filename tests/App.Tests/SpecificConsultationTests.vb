@@ -13,12 +13,8 @@ Public Class SpecificConsultationTests
 
     ''' <summary>Lines 50 × 4 = 200 and 30 × 2 = 60 on a kind 51 claim; runs mode 0, then mode 2 as a caller does.</summary>
     Private Shared Function RunMode2(basic As BasicInfo, ByRef consInv As SpecificConsultationInvoice) As TotalInfo
-        basic.SetServiceDays(8)
         Dim inv As New DetailInfoInvoice
-        inv.AddDetail(NewDetail(NewCareService("51", "1111", 800), 800), basic, True)
-        Dim t As TotalInfo = CType(inv.CalcDetail(basic)(0), TotalInfo)
-        t.SetPlanUnits(16765)
-        t = inv.CalcTotal(t, basic, 0, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Dim t = FacilityClaim(basic, inv)
         consInv = New SpecificConsultationInvoice
         consInv.AddConsultation(Line("褥瘡", 50, 4, "0012"))
         consInv.AddConsultation(Line("感染対策", 30, 2))

@@ -4,12 +4,8 @@ Public Class SyoteiTests
     <Fact>
     Public Sub Mode3PutsTheRecordTotalIntoTheKindTotal()
         Dim basic = NewBasic(NewUser())
-        basic.SetServiceDays(8)
         Dim inv As New DetailInfoInvoice
-        inv.AddDetail(NewDetail(NewCareService("51", "1111", 800), 800), basic, True)
-        Dim t As TotalInfo = CType(inv.CalcDetail(basic)(0), TotalInfo)
-        t.SetPlanUnits(16765)
-        t = inv.CalcTotal(t, basic, 0, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Dim t = FacilityClaim(basic, inv)
 
         Dim r As New RecuperationEmergencySyotei
         r.SetTreatmentEmergencyTotal(300)

@@ -78,4 +78,14 @@ Public Module TestData
         Return detail
     End Function
 
+    ''' <summary>A kind 51 claim (10.72 yen) of one 800-unit line, after CalcDetail and CalcTotal mode 0.</summary>
+    Public Function FacilityClaim(ByVal basic As BasicInfo, ByVal inv As DetailInfoInvoice) As TotalInfo
+        basic.SetServiceDays(8)
+        inv.AddDetail(NewDetail(NewCareService("51", "1111", 800), 800), basic, True)
+        Dim t As TotalInfo = CType(inv.CalcDetail(basic)(0), TotalInfo)
+        t.SetPlanUnits(16765)
+        Return inv.CalcTotal(t, basic, 0, Nothing, Nothing, Nothing,
+                             inv.GetDetailForSyoguksn("51"), inv.GetDetailForTokuteiSyoguksn("51"), inv.GetDetailForBaseUpksn("51"))
+    End Function
+
 End Module
