@@ -22,12 +22,9 @@ Public Class ServiceUnitPriceMaster
     ''' サービス種類・地域区分・年月の1単位の単価を返す。ない場合は0を返す。
     ''' </summary>
     Public Function GetAreaUnitPrice(ByVal serviceKindCode As String, ByVal areaType As String, ByVal yyyymm As String) As Integer
-        For Each row As Dictionary(Of String, String) In rows
-            If row("ServiceKindCode") = serviceKindCode AndAlso row("AreaType") = areaType AndAlso CSVUtil.InMonth(row, yyyymm) Then
-                Return CInt(row("UnitPrice"))
-            End If
-        Next
-        Return 0
+        Dim row As Dictionary(Of String, String) = CSVUtil.FindRow(rows, yyyymm, _
+            Function(r) r("ServiceKindCode") = serviceKindCode AndAlso r("AreaType") = areaType)
+        Return If(row Is Nothing, 0, CInt(row("UnitPrice")))
     End Function
 
 End Class

@@ -22,12 +22,9 @@ Public Class ExternalServiceKindPayLimitMaster
     ''' サービス種類・要介護状態区分・年月の支給限度単位数を返す。ない場合は0を返す。
     ''' </summary>
     Public Function GetExternalServiceUnitage(ByVal serviceKindCode As String, ByVal careStateCode As String, ByVal yyyymm As String) As Integer
-        For Each row As Dictionary(Of String, String) In rows
-            If row("ServiceKindCode") = serviceKindCode AndAlso row("CareStateCode") = careStateCode AndAlso CSVUtil.InMonth(row, yyyymm) Then
-                Return CInt(row("Unitage"))
-            End If
-        Next
-        Return 0
+        Dim row As Dictionary(Of String, String) = CSVUtil.FindRow(rows, yyyymm, _
+            Function(r) r("ServiceKindCode") = serviceKindCode AndAlso r("CareStateCode") = careStateCode)
+        Return If(row Is Nothing, 0, CInt(row("Unitage")))
     End Function
 
 End Class

@@ -35,19 +35,16 @@ Public Class ServiceKindMaster
     ''' <param name="yyyymm">対象年月</param>
     ''' <param name="styleNo">様式番号(Nothingは様式を問わない)</param>
     Public Function GetServiceKind(ByVal serviceKindCode As String, ByVal yyyymm As String, ByVal styleNo As String) As ServiceKind
-        For Each row As Dictionary(Of String, String) In rows
-            If row("ServiceKindCode") = serviceKindCode AndAlso CSVUtil.InMonth(row, yyyymm) AndAlso _
-                (styleNo Is Nothing OrElse row("StyleNo") = "" OrElse row("StyleNo") = styleNo) Then
-                Dim kind As New ServiceKind
-                kind.SetServiceKindCode(serviceKindCode)
-                kind.SetSummaryPattern(row("SummaryPattern"))
-                kind.SetDaysPattern(row("DaysPattern"))
-                kind.SetLendWelfareEquipment(row("LendWelfareEquipment") = "1")
-                kind.SetMunicipalityBenefit(row("MunicipalityBenefit") = "1")
-                Return kind
-            End If
-        Next
-        Return Nothing
+        Dim row As Dictionary(Of String, String) = CSVUtil.FindRow(rows, yyyymm, _
+            Function(r) r("ServiceKindCode") = serviceKindCode AndAlso (styleNo Is Nothing OrElse r("StyleNo") = "" OrElse r("StyleNo") = styleNo))
+        If row Is Nothing Then Return Nothing
+        Dim kind As New ServiceKind
+        kind.SetServiceKindCode(serviceKindCode)
+        kind.SetSummaryPattern(row("SummaryPattern"))
+        kind.SetDaysPattern(row("DaysPattern"))
+        kind.SetLendWelfareEquipment(row("LendWelfareEquipment") = "1")
+        kind.SetMunicipalityBenefit(row("MunicipalityBenefit") = "1")
+        Return kind
     End Function
 
 End Class

@@ -35,17 +35,14 @@ Public Class ServiceMaster
     End Function
 
     Private Function FindAreaPrice(ByVal insuranceNo As String, ByVal insurerCode As String, ByVal serviceKindCode As String, ByVal yyyymm As String, ByVal areaType As String) As AreaPriceMaster
-        For Each row As Dictionary(Of String, String) In rows
-            If row("InsuranceNo") = insuranceNo AndAlso row("InsurerCode") = insurerCode AndAlso _
-                row("ServiceKindCode") = serviceKindCode AndAlso CSVUtil.InMonth(row, yyyymm) AndAlso _
-                (areaType Is Nothing OrElse row("AreaType") = areaType) Then
-                Dim areaPrice As New AreaPriceMaster
-                areaPrice.SetUnitPrice(CInt(row("UnitPrice")))
-                areaPrice.SetPayrollTypeCode(row("PayrollTypeCode"))
-                Return areaPrice
-            End If
-        Next
-        Return Nothing
+        Dim row As Dictionary(Of String, String) = CSVUtil.FindRow(rows, yyyymm, _
+            Function(r) r("InsuranceNo") = insuranceNo AndAlso r("InsurerCode") = insurerCode AndAlso _
+                r("ServiceKindCode") = serviceKindCode AndAlso (areaType Is Nothing OrElse r("AreaType") = areaType))
+        If row Is Nothing Then Return Nothing
+        Dim areaPrice As New AreaPriceMaster
+        areaPrice.SetUnitPrice(CInt(row("UnitPrice")))
+        areaPrice.SetPayrollTypeCode(row("PayrollTypeCode"))
+        Return areaPrice
     End Function
 
 End Class

@@ -57,10 +57,11 @@ Public Class CSVUtil
     End Function
 
     ''' <summary>
-    ''' 年月(YYYYMM)が行の開始年月(StartYm)から終了年月(EndYm)の間にあるかを返す。
+    ''' 年月(YYYYMM)が開始年月(StartYm)から終了年月(EndYm)の間にあり、条件に合う最初の行を返す。ない場合はNothingを返す。
     ''' </summary>
-    Friend Shared Function InMonth(ByVal row As Dictionary(Of String, String), ByVal yyyymm As String) As Boolean
-        Return String.CompareOrdinal(row("StartYm"), yyyymm) <= 0 AndAlso String.CompareOrdinal(yyyymm, row("EndYm")) <= 0
+    Friend Shared Function FindRow(ByVal rows As IList(Of Dictionary(Of String, String)), ByVal yyyymm As String, ByVal match As Func(Of Dictionary(Of String, String), Boolean)) As Dictionary(Of String, String)
+        Return rows.FirstOrDefault(Function(row) String.CompareOrdinal(row("StartYm"), yyyymm) <= 0 AndAlso _
+                                       String.CompareOrdinal(yyyymm, row("EndYm")) <= 0 AndAlso match(row))
     End Function
 
 End Class
