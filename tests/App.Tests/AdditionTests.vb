@@ -4,23 +4,6 @@
 ''' </summary>
 Public Class AdditionTests
 
-    ''' <summary>An addition line of the kind at 0 units: S 137‰ (with the ratio), T 63‰, B 24‰.</summary>
-    Private Shared Function Addition(ByVal kind As String, ByVal type As Char, Optional ByVal ratio As Integer = 0) As DetailInfo
-        Dim service As CareService = NewCareService(kind, "6" & type & "00", If(type = "S"c, 137, If(type = "T"c, 63, 24)))
-        service.SetSyoguksn(type = "S"c)
-        service.SetTokuteiSyoguksn(type = "T"c)
-        service.SetBaseupSienKsn(type = "B"c)
-        service.SetUnitageSyoguksn(ratio)
-        Return NewDetail(service, 0)
-    End Function
-
-    Private Shared Function Line(ByVal kind As String, ByVal item As String, ByVal unitage As Integer, ByVal count As Short,
-                                 Optional ByVal supplyType As String = "1") As DetailInfo
-        Dim service As CareService = NewCareService(kind, item, unitage)
-        service.GetControlConfiguration().SetSupplyLimitType(supplyType)
-        Return NewDetail(service, unitage, count)
-    End Function
-
     Private Shared Function UnitsOf(ByVal inv As DetailInfoInvoice, ByVal kind As String) As Long()
         Return {inv.GetDetailForSyoguksn(kind).GetServiceUnitage(), inv.GetDetailForTokuteiSyoguksn(kind).GetServiceUnitage(),
                 inv.GetDetailForBaseUpksn(kind).GetServiceUnitage()}
@@ -33,15 +16,15 @@ Public Class AdditionTests
         Dim basic As BasicInfo = NewBasic(user)
         basic.AddBasicPublicExpense(New BasicPublicExpense("12", "12131015", "1234567", 100, 0))
         Dim inv As New DetailInfoInvoice()
-        Dim covered As DetailInfo = Line("15", "1111", 400, 1)
+        Dim covered As DetailInfo = NewLine("15", "1111", 400, 1)
         covered.SetPublicExpenseCount(1, 1)
         covered.SetPublicExpenseServiceUnitage(400, 1)
         inv.AddDetail(covered, basic, True)
-        inv.AddDetail(Line("15", "1211", 250, 1), basic, True)
-        inv.AddDetail(Line("11", "1111", 300, 1), basic, True)
-        inv.AddDetail(Addition("15", "S"c, 90), basic, True)
-        inv.AddDetail(Addition("15", "T"c), basic, True)
-        inv.AddDetail(Addition("15", "B"c), basic, True)
+        inv.AddDetail(NewLine("15", "1211", 250, 1), basic, True)
+        inv.AddDetail(NewLine("11", "1111", 300, 1), basic, True)
+        inv.AddDetail(NewAddition("15", "S"c, 90), basic, True)
+        inv.AddDetail(NewAddition("15", "T"c), basic, True)
+        inv.AddDetail(NewAddition("15", "B"c), basic, True)
 
         inv.CalcDetail(basic)
 
@@ -59,11 +42,11 @@ Public Class AdditionTests
     Private Shared Function LimitClaim(ByRef basic As BasicInfo, ByRef total As TotalInfo) As DetailInfoInvoice
         basic = NewBasic(NewUser())
         Dim inv As New DetailInfoInvoice()
-        inv.AddDetail(Line("15", "1111", 400, 1), basic, True)
-        inv.AddDetail(Line("15", "1211", 250, 1), basic, True)
-        inv.AddDetail(Line("15", "5001", 50, 2, "0"), basic, True)
+        inv.AddDetail(NewLine("15", "1111", 400, 1), basic, True)
+        inv.AddDetail(NewLine("15", "1211", 250, 1), basic, True)
+        inv.AddDetail(NewLine("15", "5001", 50, 2, "0"), basic, True)
         For Each type As Char In "STB"
-            inv.AddDetail(Addition("15", type), basic, True)
+            inv.AddDetail(NewAddition("15", type), basic, True)
         Next
         total = CType(inv.CalcDetail(basic)(0), TotalInfo)
         Return inv
@@ -102,11 +85,11 @@ Public Class AdditionTests
         Dim basic As BasicInfo = NewBasic(NewUser())
         basic.SetServiceDays(30)
         Dim inv As New DetailInfoInvoice()
-        inv.AddDetail(Line("33", "1111", 542, 30), basic, True)
-        inv.AddDetail(Line("33", "6143", 300, 1), basic, True)
-        inv.AddDetail(Line("33", "5001", 100, 1, "0"), basic, True)
+        inv.AddDetail(NewLine("33", "1111", 542, 30), basic, True)
+        inv.AddDetail(NewLine("33", "6143", 300, 1), basic, True)
+        inv.AddDetail(NewLine("33", "5001", 100, 1, "0"), basic, True)
         For Each type As Char In "STB"
-            inv.AddDetail(Addition("33", type), basic, True)
+            inv.AddDetail(NewAddition("33", type), basic, True)
         Next
         Dim total As TotalInfo = CType(inv.CalcDetail(basic)(0), TotalInfo)
 

@@ -1,23 +1,16 @@
 ''' <summary>Job 6: CalcDetail on the flat path (style 04): one total per service kind.</summary>
 Public Class CalcDetailTests
 
-    Private Shared Function Line(ByVal kind As String, ByVal item As String, ByVal unitage As Integer, ByVal count As Short,
-                                 Optional ByVal supplyType As String = "1", Optional ByVal userCost As Integer = 0) As DetailInfo
-        Dim service As CareService = NewCareService(kind, item, unitage)
-        service.GetControlConfiguration().SetSupplyLimitType(supplyType)
-        Return NewDetail(service, unitage, count, 90, userCost)
-    End Function
-
     <Fact>
     Public Sub LinesMakeOneTotalPerKindByItsSummaryAndDaysPattern()
         Dim basic As BasicInfo = NewBasic(NewUser())
         basic.SetServiceDays(20)
         Dim inv As New DetailInfoInvoice()
-        inv.AddDetail(Line("15", "1111", 200, 2, userCost:=429), basic, True)
-        Dim offLimit As DetailInfo = Line("15", "5001", 50, 2, "0")
+        inv.AddDetail(NewLine("15", "1111", 200, 2, userCost:=429), basic, True)
+        Dim offLimit As DetailInfo = NewLine("15", "5001", 50, 2, "0")
         offLimit.GetCareService().GetControlConfiguration().SetServiceDayType("1")
         inv.AddDetail(offLimit, basic, True)
-        inv.AddDetail(Line("51", "1111", 700, 3, userCost:=2252), basic, True)
+        inv.AddDetail(NewLine("51", "1111", 700, 3, userCost:=2252), basic, True)
 
         Dim totals As IList = inv.CalcDetail(basic)
 
@@ -38,8 +31,8 @@ Public Class CalcDetailTests
         Dim basic As BasicInfo = NewBasic(NewUser())
         basic.SetServiceDays(30)
         Dim inv As New DetailInfoInvoice()
-        inv.AddDetail(Line("33", "1111", 542, 30, firstSupplyType), basic, True)
-        inv.AddDetail(Line("33", "6143", 300, 1), basic, True)
+        inv.AddDetail(NewLine("33", "1111", 542, 30, firstSupplyType), basic, True)
+        inv.AddDetail(NewLine("33", "6143", 300, 1), basic, True)
         Dim total As TotalInfo = CType(inv.CalcDetail(basic)(0), TotalInfo)
         Assert.Equal(30, total.GetServiceDays())
         inv.CalcTotal(total, basic, 0, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
@@ -67,8 +60,8 @@ Public Class CalcDetailTests
             Dim basic As BasicInfo = NewBasic(NewUser(), style)
             basic.SetStartYmd("20240420")
             Dim inv As New DetailInfoInvoice()
-            inv.AddDetail(Line("15", "1111", 100, 8), basic, True)
-            inv.AddDetail(Line("15", "1211", 100, 7), basic, True)
+            inv.AddDetail(NewLine("15", "1111", 100, 8), basic, True)
+            inv.AddDetail(NewLine("15", "1211", 100, 7), basic, True)
             inv.CalcDetail(basic)
             Assert.Equal(If(style = "03", 11, 15), inv.GetTotal("15").GetServiceDays())
         Next

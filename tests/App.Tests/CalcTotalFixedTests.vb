@@ -23,17 +23,13 @@ Public Class CalcTotalFixedTests
         Return NewDetail(NewCareService("15", item, units), units, 1, rate, cost)
     End Function
 
-    Private Shared Function Split(ByVal t As TotalInfo) As Long()
-        Return {t.GetInsuranceTotalMoney(), t.GetInsuranceAmountClaimed(), t.GetInsuranceUserWeightedAmount()}
-    End Function
-
     <Fact>
     Public Sub OverLimitUnitsComeOffTheDearestLineAndTheUserPaysForWhatIsLeft()
         ' Plan 500 of 650: 429 / 400 = 1.0725 > 268 / 250 = 1.072, so D1 gives up the 150 units.
         Dim total As TotalInfo = Fixed(NewBasic(NewUser(), "03"), 500, Line("1111", 400, 90, 429), Line("1211", 250, 90, 268))
 
         ' floor(500 × 10.72) = 5360; user floor(250 × 429 / 400) + 268 = 536; insurance 4824.
-        Assert.Equal({5360L, 4824L, 536L}, Split(total))
+        Assert.Equal({5360L, 4824L, 536L}, MoneySplit(total))
     End Sub
 
     <Fact>
@@ -42,7 +38,7 @@ Public Class CalcTotalFixedTests
                                        Line("1111", 400, 90, 429), Line("1112", 100, 90, 108), Line("1211", 250, 80, 536))
 
         ' Kind: floor(750 × 10.72) = 8040, user 429 + 108 + 536 = 1073, insurance 6967.
-        Assert.Equal({8040L, 6967L, 1073L}, Split(total))
+        Assert.Equal({8040L, 6967L, 1073L}, MoneySplit(total))
         Dim priceGroup As TotalInfo = total.GetSubTotalInfo("151072")
         ' Rate 90: floor(500 × 10.72) = 5360 - 537 = 4823; rate 80: floor(250 × 10.72) = 2680 - 536 = 2144.
         Assert.Equal({4823L, 537L}, {priceGroup.GetSubTotalInfo("15107290").GetInsuranceAmountClaimed(),

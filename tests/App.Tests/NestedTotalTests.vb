@@ -26,8 +26,7 @@ Public Class NestedTotalTests
     End Function
 
     Private Shared Sub AssertMoney(ByVal total As TotalInfo, ByVal money As Long, ByVal insurance As Long, ByVal user As Long)
-        Assert.Equal({money, insurance, user},
-                     {total.GetInsuranceTotalMoney(), total.GetInsuranceAmountClaimed(), total.GetInsuranceUserWeightedAmount()})
+        Assert.Equal({money, insurance, user}, MoneySplit(total))
     End Sub
 
     <Fact>

@@ -62,6 +62,29 @@ Public Module TestData
         Return service
     End Function
 
+    ''' <summary>A line of count × unitage units on a service master row of the supply limit type ("0": outside the limit).</summary>
+    Public Function NewLine(ByVal kind As String, ByVal item As String, ByVal unitage As Integer, ByVal count As Short,
+                            Optional ByVal supplyType As String = "1", Optional ByVal userCost As Integer = 0) As DetailInfo
+        Dim service As CareService = NewCareService(kind, item, unitage)
+        service.GetControlConfiguration().SetSupplyLimitType(supplyType)
+        Return NewDetail(service, unitage, count, 90, userCost)
+    End Function
+
+    ''' <summary>An addition line of the kind at 0 units: S 処遇改善 137‰ (with the ratio), T 特定処遇改善 63‰, B ベースアップ等支援 24‰.</summary>
+    Public Function NewAddition(ByVal kind As String, ByVal type As Char, Optional ByVal ratio As Integer = 0) As DetailInfo
+        Dim service As CareService = NewCareService(kind, "6" & type & "00", If(type = "S"c, 137, If(type = "T"c, 63, 24)))
+        service.SetSyoguksn(type = "S"c)
+        service.SetTokuteiSyoguksn(type = "T"c)
+        service.SetBaseupSienKsn(type = "B"c)
+        service.SetUnitageSyoguksn(ratio)
+        Return NewDetail(service, 0)
+    End Function
+
+    ''' <summary>The money of a total, its insurance claim and its user share.</summary>
+    Public Function MoneySplit(ByVal total As TotalInfo) As Long()
+        Return {total.GetInsuranceTotalMoney(), total.GetInsuranceAmountClaimed(), total.GetInsuranceUserWeightedAmount()}
+    End Function
+
     ''' <summary>A detail line of the service: count × unitage units at the benefit rate.</summary>
     Public Function NewDetail(ByVal service As CareService, ByVal unitage As Integer, Optional ByVal count As Short = 1,
                               Optional ByVal benefitRate As Integer = 90, Optional ByVal userCost As Integer = 0) As DetailInfo
