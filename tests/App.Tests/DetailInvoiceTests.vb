@@ -61,6 +61,26 @@ Public Class DetailInvoiceTests
     End Sub
 
     <Fact>
+    Public Sub RemovingTheAdditionLinesRenumbersTheRest()
+        ' Each of the three removals renumbers as RemoveDetail does, so a seq finds its line again.
+        Dim basic As BasicInfo = NewBasic(NewUser())
+        Dim inv As New DetailInfoInvoice()
+        For Each line As DetailInfo In {NewLine("11", "1111", 400, 1), NewAddition("11", "S"c), NewLine("11", "1211", 250, 1),
+                                        NewAddition("11", "T"c), NewLine("11", "2111", 300, 1), NewAddition("11", "B"c),
+                                        NewLine("11", "2211", 200, 1)}
+            inv.AddDetail(line, basic, True)
+        Next
+        Dim seqs = Function() inv.GetDetailList().Cast(Of DetailInfo)().Select(Function(d) d.GetServiceItemCode() & ":" & d.GetDetailSeq())
+        inv.RemoveAllDetailForSyoguksn()
+        Assert.Equal({"1111:1", "1211:2", "6T00:3", "2111:4", "6B00:5", "2211:6"}, seqs())
+        inv.RemoveAllDetailForTktSyoguksn()
+        Assert.Equal({"1111:1", "1211:2", "2111:3", "6B00:4", "2211:5"}, seqs())
+        inv.RemoveAllDetailInfoForBaseUpksn()
+        Assert.Equal({"1111:1", "1211:2", "2111:3", "2211:4"}, seqs())
+        Assert.Equal("2211", inv.GetDetail(4).GetServiceItemCode())
+    End Sub
+
+    <Fact>
     Public Sub CheckWithBasicInfoNeedsDeathReasonLeavingDateAndStartDate()
         Dim basic As BasicInfo = NewBasic(NewUser())
         Dim inv As New DetailInfoInvoice()

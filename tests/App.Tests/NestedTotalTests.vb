@@ -138,15 +138,35 @@ Public Class NestedTotalTests
     <Fact>
     Public Sub SoTotalSumsTheClaimsOfItsKindWhicheverEntryIsAsked()
         ' A2 rate 90: 400 × 11.40 = 4560, insurance 4104, user 456; rate 80: 250 × 11.40 = 2850,
-        ' insurance 2280, user 570; the node has no money before its roll-up. Each entry is asked
-        ' of a fresh claim, since the answer is also written into the entry.
+        ' insurance 2280, user 570; the node has no money before its roll-up. The sums go on the
+        ' copy, so each entry of one claim gives them, in any order, and keeps its own.
         Dim inv As DetailInfoInvoice = Nothing
+        Dim totals As ITotalInfoInvoice = SoEntries(inv)
         Assert.Equal({"A2", "A2114080", "A2114090", "A4", "A4100080", "A4100090"},
-                     SoEntries(inv).GetTotalServiceList().Cast(Of String)())
-        For Each key As String In {"A2", "A2114080", "A2114090"}
-            Dim so As TotalInfo = SoEntries(inv).GetSOTotal(key)
+                     totals.GetTotalServiceList().Cast(Of String)())
+        For Each key As String In {"A2114090", "A2114080", "A2"}
+            Dim so As TotalInfo = totals.GetSOTotal(key)
             Assert.Equal({6384L, 1026L}, {so.GetInsuranceAmountClaimed(), so.GetInsuranceUserWeightedAmount()})
         Next
+        Assert.Equal({4104L, 456L}, {totals.GetTotal("A2114090").GetInsuranceAmountClaimed(),
+                                     totals.GetTotal("A2114090").GetInsuranceUserWeightedAmount()})
+    End Sub
+
+    <Fact>
+    Public Sub SoUpdateWithUnitsOutsideTheLimitRaisesEachEntryOnceAndKeepsTheirUnits()
+        Dim inv As DetailInfoInvoice = Nothing
+        Dim totals As ITotalInfoInvoice = SoEntries(inv)
+        Dim entry = Function(key As String) CType(totals.GetHashTotalList()(key), TotalInfo)
+        entry("A2114090").SetUnitsLimitAmountManagementOff(100)
+        Dim incoming As TotalInfo = CType(inv.GetTotal("A2").GetSubTotalInfo("A21140").GetSubTotalInfo("A2114080").Clone(), TotalInfo)
+        incoming.SetTotalUnitage(30)
+        incoming.SetUnitsLimitAmountManagementOff(30)
+        totals.UpdateSOTotal(incoming)
+
+        ' The rate 80 entry merges the 30 units and the 30 outside the limit once: 250 + 30 / 30.
+        ' The rate 90 entry keeps its 400 units and has 100 + 30 outside the limit.
+        Assert.Equal({280L, 30L}, {entry("A2114080").GetTotalUnitage(), entry("A2114080").GetUnitsLimitAmountManagementOff()})
+        Assert.Equal({400L, 130L}, {entry("A2114090").GetTotalUnitage(), entry("A2114090").GetUnitsLimitAmountManagementOff()})
     End Sub
 
     <Fact>

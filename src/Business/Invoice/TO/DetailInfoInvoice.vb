@@ -194,13 +194,14 @@ Public Class DetailInfoInvoice
     ''' </summary>
     ''' <remarks></remarks>
     Public Sub RemoveAllDetailForSyoguksn() Implements IDetailInfoInvoice.RemoveAllDetailForSyoguksn
-        ' Walks backwards so RemoveAt does not shift items not yet visited. SetSeqNo is not called
-        ' here.
+        ' Walks backwards so RemoveAt does not shift items not yet visited, then renumbers as
+        ' RemoveDetail does.
         For i As Integer = Me.detailList.Count - 1 To 0 Step -1
             If CType(detailList.GetByIndex(i), DetailInfo).IsSyoguKsn Then
                 Me.detailList.RemoveAt(i)
             End If
         Next
+        SetSeqNo()
     End Sub
 
     ''' <summary>
@@ -208,13 +209,13 @@ Public Class DetailInfoInvoice
     ''' </summary>
     ''' <remarks></remarks>
     Public Sub RemoveAllDetailForTktSyoguksn() Implements IDetailInfoInvoice.RemoveAllDetailForTktSyoguksn
-        ' Walks backwards for the same reason as RemoveAllDetailForSyoguksn. SetSeqNo is not
-        ' called here.
+        ' Walks backwards and renumbers for the same reason as RemoveAllDetailForSyoguksn.
         For i As Integer = Me.detailList.Count - 1 To 0 Step -1
             If CType(detailList.GetByIndex(i), DetailInfo).IsTokuteiSyoguKsn Then
                 Me.detailList.RemoveAt(i)
             End If
         Next
+        SetSeqNo()
     End Sub
 
     ''' <summary>
@@ -222,13 +223,13 @@ Public Class DetailInfoInvoice
     ''' </summary>
     ''' <remarks></remarks>
     Public Sub RemoveAllDetailInfoForBaseUpksn() Implements IDetailInfoInvoice.RemoveAllDetailInfoForBaseUpksn
-        ' Walks backwards for the same reason as RemoveAllDetailForSyoguksn. SetSeqNo is not
-        ' called here.
+        ' Walks backwards and renumbers for the same reason as RemoveAllDetailForSyoguksn.
         For i As Integer = Me.detailList.Count - 1 To 0 Step -1
             If CType(detailList.GetByIndex(i), DetailInfo).IsBaseupSienKsn Then
                 Me.detailList.RemoveAt(i)
             End If
         Next
+        SetSeqNo()
     End Sub
 
 #End Region

@@ -185,9 +185,9 @@ Namespace Business.Invoice.TO
                     sensorUnitagePower = 0
                     sensorPeunitagePower = 0
                     offUnitagePower = total.GetUnitsLimitAmountManagementOff()
-                    ' Kind-wide sums are taken only when the incoming total has no off units.
-                    ' Otherwise each entry instead has its own off units raised by the incoming
-                    ' ones.
+                    ' Kind-wide sums are taken and spread only when the incoming total has no off
+                    ' units. Otherwise each other entry of the kind has its own off units raised by
+                    ' the incoming ones; the matched entry has them from the merge above.
                     For i As Integer = 0 To keyList.Count - 1
                         If keyList(i).ToString.Substring(0, 2).Equals(total.GetServiceKindCode()) _
                         AndAlso total.GetUnitsLimitAmountManagementOff = 0 Then
@@ -200,10 +200,10 @@ Namespace Business.Invoice.TO
                     For i As Integer = 0 To keyList.Count - 1
                         If keyList(i).ToString.Substring(0, 2).Equals(total.GetServiceKindCode()) Then
 
-                            CType(totalList(keyList(i).ToString()), TotalInfo).SetTotalUnitage(sensorPeunitagePower)
                             If total.GetUnitsLimitAmountManagementOff() = 0 Then
+                                CType(totalList(keyList(i).ToString()), TotalInfo).SetTotalUnitage(sensorPeunitagePower)
                                 CType(totalList(keyList(i).ToString()), TotalInfo).SetUnitsLimitAmountManagement(sensorUnitagePower)
-                            Else
+                            ElseIf Not keyList(i).ToString().Equals(sokey) Then
                                 CType(totalList(keyList(i).ToString()), TotalInfo).SetUnitsLimitAmountManagementOff(offUnitagePower + CType(totalList(keyList(i).ToString()), TotalInfo).GetUnitsLimitAmountManagementOff)
                             End If
                         End If
@@ -224,10 +224,9 @@ Namespace Business.Invoice.TO
         '----------------------------------------------------------------------
         Public Function GetSOTotal(ByVal totalInfoGroupKey As String) As TotalInfo Implements ITotalInfoInvoice.GetSOTotal
 
-            ' Returns Nothing when the table is empty or the key is missing. Otherwise it writes
-            ' the summed insurer claim and user share of all entries sharing the key's first two
-            ' characters into the stored entry itself, so this read changes the table. It then
-            ' returns a copy.
+            ' Returns Nothing when the table is empty or the key is missing. Otherwise it returns
+            ' a copy of the entry carrying the summed insurer claim and user share of all entries
+            ' sharing the key's first two characters; the stored entries are left as they were.
             If totalList.Count <> 0 Then
                 Dim tempUnitageTotalInfo As New TotalInfo
                 Dim returnFoodCostTotalInfo As New TotalInfo
@@ -244,13 +243,14 @@ Namespace Business.Invoice.TO
                         End If
                     Next
 
-                    ' Written after the loop, so the entry's own amounts are summed before they are replaced.
-                    CType(totalList(totalInfoGroupKey), TotalInfo).SetInsuranceAmountClaimed(tempUnitageTotalInfo.GetInsuranceAmountClaimed)
-
-                    CType(totalList(totalInfoGroupKey), TotalInfo).SetInsuranceUserWeightedAmount(tempUnitageTotalInfo.GetInsuranceUserWeightedAmount)
-
                     '総合事業
-                    Return CType(CType(totalList(totalInfoGroupKey), TotalInfo).Clone(), TotalInfo)
+                    returnFoodCostTotalInfo = CType(CType(totalList(totalInfoGroupKey), TotalInfo).Clone(), TotalInfo)
+
+                    returnFoodCostTotalInfo.SetInsuranceAmountClaimed(tempUnitageTotalInfo.GetInsuranceAmountClaimed)
+
+                    returnFoodCostTotalInfo.SetInsuranceUserWeightedAmount(tempUnitageTotalInfo.GetInsuranceUserWeightedAmount)
+
+                    Return returnFoodCostTotalInfo
 
                 End If
             Else
