@@ -54,6 +54,10 @@ Public Class BasicInfoTests
         user.AddUserCareState(soState)
         Assert.Equal("13", New BasicInfo(user, Ym, "28").GetCareStateCode())
         Assert.Equal("21", New BasicInfo(user, Ym, "04").GetCareStateCode())
+
+        ' a user with no care state in force gets a blank one
+        Assert.Equal("", New BasicInfo(New User, Ym).GetCareStateCode())
+        Assert.Equal("", New BasicInfo(New User, Ym, "04").GetCareStateCode())
     End Sub
 
     <Fact>

@@ -115,7 +115,7 @@ Public Class BasicInfo : Implements ICloneable
             Me.user = DirectCast(user.Clone, Ledger.MUser.TO.User)
 
             ' The empty-name check reads the argument, not the clone. With an empty name the rate
-            ' is 0 and careState keeps its field default of Nothing.
+            ' is 0 and careState is set to an empty placeholder below.
             If String.Empty.Equals(user.GetName) Then
                 '利用者がNothingであれば、保険給付率を0にする
                 insureBenefitRate = 0
@@ -142,6 +142,9 @@ Public Class BasicInfo : Implements ICloneable
                     insureBenefitRate = 0
                 End If
             End If
+            If careState Is Nothing Then
+                careState = New Ledger.MUser.TO.UserCareState("", "", "")
+            End If
         Catch bex As BusinessException
             Throw bex
         End Try
@@ -165,9 +168,9 @@ Public Class BasicInfo : Implements ICloneable
         careState = Me.user.GetUserCareStateByEndOfMonth(serviceYmm, styleNo)
 
         ' With no form-specific care state, falls back to the month-end lookup without a form
-        ' number.
+        ' number, and with none at all to the empty placeholder of the chained constructor.
         If IsNothing(careState) Then
-            careState = Me.user.GetUserCareStateByEndOfMonth(serviceYmm)
+            careState = If(Me.user.GetUserCareStateByEndOfMonth(serviceYmm), New Ledger.MUser.TO.UserCareState("", "", ""))
         End If
 
     End Sub
