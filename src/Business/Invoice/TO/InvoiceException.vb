@@ -13,9 +13,9 @@ Namespace Business.Invoice.TO
         ''' </summary>
         ''' <param name="message">エラーメッセージ</param>
         Public Sub New(ByVal message As String)
-            ' This constructor leaves dialogKind as Nothing; only the two-argument overload sets
-            ' 警告.
+            ' This constructor sets dialogKind to 警告, as the two-argument overload does.
             MyBase.New(message)
+            dialogKind = "警告"
         End Sub
 
         ''' <summary>
