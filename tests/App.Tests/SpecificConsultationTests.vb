@@ -81,6 +81,8 @@ Public Class SpecificConsultationTests
         Dim first = consInv.GetSpecificConsultation(1)
         Assert.Equal("感染対策", first.GetWoundName())
         first.SetServiceUnitage(90)
+        first.SetPublicExpenseServiceUnitage(90, 1)
+        Assert.Equal(0, consInv.GetTotalPublicExpenseServiceUnitage(1))   ' the copy has its own slots
         consInv.UpdateConsultation(first)
         Assert.Equal(100, consInv.GetTotalServiceUnitage())   ' 90 + 10
         Assert.Equal(2S, CType(consInv.GetSpecificConsultationList()(1), SpecificConsultation).GetSeqNo())

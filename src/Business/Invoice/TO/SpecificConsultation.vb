@@ -316,10 +316,12 @@ Namespace Business.Invoice.TO
         ''' </summary>
         ''' <remarks></remarks>
         Public Function Clone() As Object Implements System.ICloneable.Clone
-            ' MemberwiseClone copies references. The clone shares both per-programme arrays and
-            ' the MedicalCare object with the source, so setting a programme count or amount on
-            ' one changes the other.
-            Return Me.MemberwiseClone()
+            ' MemberwiseClone copies references. The clone gets its own copies of both
+            ' per-programme arrays and shares the MedicalCare object with the source.
+            Dim copy As SpecificConsultation = CType(Me.MemberwiseClone(), SpecificConsultation)
+            copy.publicExpenseCount = CType(Me.publicExpenseCount.Clone(), Short())
+            copy.publicExpenseServiceUnitage = CType(Me.publicExpenseServiceUnitage.Clone(), Long())
+            Return copy
         End Function
 
     End Class
