@@ -653,8 +653,10 @@ Namespace Business.Invoice.TO
                     End If
                     If tradingVolume = 2 Then
                         sb.Append(Util.CSVUtil.ToCSVZero(tradingVolumePublicExpenseAmountClaimed(no)))
-                    Else
+                    ElseIf tradingVolume = 3 Then
                         sb.Append(Util.CSVUtil.ToCSVZero(tradingVolumeConsultationPublicExpenseAmountClaimed(no)))
+                    Else
+                        sb.Append(Util.CSVUtil.ToCSVZero(0))
                     End If
                     ' The imprisoned per-fund amount is the last field of each slot, and on the
                     ' final slot it is also the last field of the record.
