@@ -181,6 +181,8 @@ Namespace Solratra.Zalvaria.Jigyosyo.Business.Invoice.TO
                 ' the intended line.
                 Dim mapNo As Integer = CType(detailList.GetKey(detail.GetDetailSeq - 1), Integer)
                 detailList(mapNo) = detail.Clone
+            Catch exp As ArgumentOutOfRangeException
+                Throw New BusinessException(ErrorMessageResource.GetInstance().GetMessage("BSN029"), New Exception)
             Catch exp As ArgumentNullException
                 Throw New BusinessException(ErrorMessageResource.GetInstance().GetMessage("BSN029"), New Exception)
             Catch exp As BusinessException
@@ -490,6 +492,7 @@ Namespace Solratra.Zalvaria.Jigyosyo.Business.Invoice.TO
                             End If
                         End If
                     Next
+                    detailList(detailList.GetKey(i - 1)) = detailInfo
                 Next
 
             Catch exp As BusinessException
@@ -575,7 +578,7 @@ Namespace Solratra.Zalvaria.Jigyosyo.Business.Invoice.TO
                             totalObj.SetServiceKindCode(detail.GetServiceKindCode)
                             totalObj.SetSSHokensyaCD(detail.GetUserAddress)
                             totalObj.SetBenefitRate(detail.GetBenefitRate)
-                            totalObj.SetBenefitRate(detail.GetUserCost)
+                            totalObj.SetUserWeightedAmount(detail.GetUserCost)
                             ' Both flags start True. Any line whose terminal care system is not
                             ' "2" clears Taminaru. Jitunisu survives only while such lines are
                             ' kind 13 with calc unit "03". Once cleared, neither flag is set back
@@ -1545,9 +1548,9 @@ Namespace Solratra.Zalvaria.Jigyosyo.Business.Invoice.TO
                                         Dim unit As Integer = ServiceUnitPriceMaster.GetInstance.GetAreaUnitPrice(officeService.GetServiceKindCode, serviceObj.GetAreaType, basic.GetServiceYmm)
                                         areaPriceMst.SetUnitPrice(unit)
                                     End If
+                                    '１単位あたりの地域単価を返す
+                                    Return areaPriceMst.GetUnitPrice
                                 End If
-                                '１単位あたりの地域単価を返す
-                                Return areaPriceMst.GetUnitPrice
                             Case Else
                                 '単位数マスターから該当情報を抽出する
                                 Return ServiceUnitPriceMaster.GetInstance.GetAreaUnitPrice(detail.GetServiceKindCode, officeService.GetAreaType, basic.GetServiceYmm)
@@ -2549,9 +2552,10 @@ Namespace Solratra.Zalvaria.Jigyosyo.Business.Invoice.TO
                             maxUnitPrice = admin.GetUnitPrice
                             itemCode = admin.GetServiceItemCode
                         Else
-                            If admin.GetServiceKindCode < itemCode Then
+                            If admin.GetServiceItemCode < itemCode Then
                                 itemCode = admin.GetServiceItemCode
-                            ElseIf admin.GetServiceKindCode.Equals(itemCode) AndAlso maxUnitPrice < admin.GetUnitPrice Then
+                                maxUnitPrice = admin.GetUnitPrice
+                            ElseIf admin.GetServiceItemCode.Equals(itemCode) AndAlso maxUnitPrice < admin.GetUnitPrice Then
                                 maxUnitPrice = admin.GetUnitPrice
                             End If
                         End If
