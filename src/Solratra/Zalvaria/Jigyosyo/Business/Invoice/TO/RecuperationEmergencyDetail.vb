@@ -261,11 +261,14 @@ Namespace Solratra.Zalvaria.Jigyosyo.Business.Invoice.TO
         ''' <returns>クローン</returns>
         ''' <remarks></remarks>
         Public Function Clone() As Object Implements System.ICloneable.Clone
-            ' MemberwiseClone gives a new object, but the woundName, startDate and recapitulation
-            ' fields still point to the same arrays as the source. A Set call that writes one of
-            ' those arrays on either object is seen by both. Only seqNo and the scalar fields are
-            ' independent.
-            Return MemberwiseClone()
+            ' MemberwiseClone gives a new object, and the woundName, startDate and recapitulation
+            ' arrays are then copied, so a Set call that writes one of those arrays on either
+            ' object is not seen by the other. seqNo and the scalar fields are independent too.
+            Dim copy As RecuperationEmergencyDetail = CType(MemberwiseClone(), RecuperationEmergencyDetail)
+            copy.woundName = CType(Me.woundName.Clone(), String())
+            copy.startDate = CType(Me.startDate.Clone(), String())
+            copy.recapitulation = CType(Me.recapitulation.Clone(), String())
+            Return copy
         End Function
 
     End Class
