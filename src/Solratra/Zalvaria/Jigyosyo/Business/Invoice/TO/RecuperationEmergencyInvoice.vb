@@ -126,9 +126,9 @@ Namespace Solratra.Zalvaria.Jigyosyo.Business.Invoice.TO
         Public Sub UpdateDetail(ByVal detail As RecuperationEmergencyDetail) Implements IRecuperationEmergencyInvoice.UpdateDetail
             Try
                 ' The position used is seqNo - 1. An out-of-range seqNo raises
-                ' ArgumentOutOfRangeException, which the Catch does not convert.
+                ' ArgumentOutOfRangeException, which the Catch converts to a BusinessException.
                 detailList.SetByIndex(detail.GetSeqNo() - 1, CType(detail.Clone(), RecuperationEmergencyDetail))
-            Catch ex As ArgumentNullException
+            Catch ex As ArgumentOutOfRangeException
                 Throw New BusinessException(Util.Resource.ErrorMessageResource.GetInstance().GetMessage("BSN001"), ex)
             End Try
         End Sub
