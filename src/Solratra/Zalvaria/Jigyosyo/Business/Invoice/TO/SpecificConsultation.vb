@@ -233,10 +233,13 @@ Namespace Solratra.Zalvaria.Jigyosyo.Business.Invoice.TO
         '2012/08/28 ADD END
 
         Public Function Clone() As Object Implements System.ICloneable.Clone
-            ' Shallow copy: the two public-expense arrays and medicalCare are shared.
-            ' SetPublicExpenseCount or SetPublicExpenseServiceUnitage on a clone therefore also
-            ' changes the object it came from.
-            Return Me.MemberwiseClone()
+            ' Shallow copy, except that the two public-expense arrays are copied; medicalCare is shared.
+            ' SetPublicExpenseCount or SetPublicExpenseServiceUnitage on a clone therefore does not
+            ' change the object it came from.
+            Dim copy As SpecificConsultation = CType(Me.MemberwiseClone(), SpecificConsultation)
+            copy.publicExpenseCount = CType(publicExpenseCount.Clone(), Short())
+            copy.publicExpenseServiceUnitage = CType(publicExpenseServiceUnitage.Clone(), Long())
+            Return copy
         End Function
     End Class
 End Namespace
