@@ -180,10 +180,13 @@ Namespace Solratra.Zalvaria.Jigyosyo.Business.Invoice.TO
         ''' クローンを生成します。
         ''' </remarks>
         Public Function Clone() As Object Implements System.ICloneable.Clone
-            ' MemberwiseClone copies the array references, not the arrays. The clone and the
-            ' original share all three funding arrays, so an indexed setter on either one changes
-            ' both.
-            Return Me.MemberwiseClone
+            ' MemberwiseClone copies the array references, not the arrays, so each of the three
+            ' funding arrays is copied afterwards to give the clone its own.
+            Dim cln As SpecificImprisonedPerson = CType(Me.MemberwiseClone, SpecificImprisonedPerson)
+            cln.publicExpenseLoadAmountTotal = CType(Me.publicExpenseLoadAmountTotal.Clone, Long())
+            cln.publicExpenseAmountClaimed = CType(Me.publicExpenseAmountClaimed.Clone, Long())
+            cln.personLoadMonthlySum = CType(Me.personLoadMonthlySum.Clone, Long())
+            Return cln
         End Function
 #End Region
     End Class
@@ -392,6 +395,7 @@ Namespace Solratra.Zalvaria.Jigyosyo.Business.Invoice.TO
 
             '明細情報
             cln.SetRecordSeqNo(Me.recordSeqNo)
+            cln.SetServiceKindCode(Me.serviceKindCode)
             cln.SetServiceItemCode(Me.serviceItemCode)
             cln.SetCostUnitPrice(Me.costUnitPrice)
             cln.SetAmountLoadLimit(Me.amountLoadLimit)
