@@ -1535,7 +1535,7 @@ Namespace Solratra.Zalvaria.Jigyosyo.Business.Invoice.TO
                         ' computed user cost.
                         detailtotalinfo.SetUserWeightedAmount(detailtotalinfo.GetUserWeightedAmount + totaldetail.GetUserCost)
 
-                        detailtotalinfo.SetInsuranceUserWeightedAmount(detailtotalinfo.GetInsuranceAmountClaimed() + (totaldetail.GetUserCost * totaldetail.GetServiceCount))
+                        detailtotalinfo.SetInsuranceUserWeightedAmount(detailtotalinfo.GetInsuranceUserWeightedAmount() + (totaldetail.GetUserCost * totaldetail.GetServiceCount))
 
                         '加算分の公費も含める
                         detailtotalinfo.SetPublicExpenseCount(detailtotalinfo.GetPublicExpenseCount(1) + totaldetail.GetPublicExpenseCount(1), 1)
