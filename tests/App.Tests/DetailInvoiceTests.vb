@@ -44,11 +44,11 @@ Public Class DetailInvoiceTests
         Assert.Equal(350, inv.GetDetail(2).GetUnitage())
         Assert.Equal(250, inv.GetDetail(1).GetUnitage())
 
-        ' a bad seq: Remove reports WKB029; Update lets ArgumentOutOfRangeException through (P9)
+        ' a bad seq: Remove and Update report WKB029
         Dim stray As DetailInfo = NewDetail(service, 400)
         stray.SetDetailSeq(5)
         Assert.Equal(Message("WKB029"), Assert.Throws(Of BusinessException)(Sub() inv.RemoveDetail(stray)).Message)
-        Assert.Throws(Of ArgumentOutOfRangeException)(Sub() inv.UpdateDetail(stray, basic))
+        Assert.Equal(Message("WKB029"), Assert.Throws(Of BusinessException)(Sub() inv.UpdateDetail(stray, basic)).Message)
 
         ' a failed check leaves the list as it was; addition lines skip the checks
         Dim limited As CareService = NewCareService("11", "2111", 500)

@@ -79,6 +79,10 @@ Public Class RecuperationEmergencyTests
         recInv.UpdateDetail(first)
         Assert.Equal(20, recInv.GetTotalHouseCallDays())  ' 6 + 4 + 10
         Assert.Equal(10S, CType(recInv.GetDetailList()(2), RecuperationEmergencyDetail).GetHouseCallDays())
+
+        ' a page whose seq is past the end
+        moved.SetSeqNo(4)
+        Assert.Equal("更新する情報が存在しません。", Assert.Throws(Of Business.BusinessException)(Sub() recInv.UpdateDetail(moved)).Message)   ' EKB001
     End Sub
 
     <Fact>

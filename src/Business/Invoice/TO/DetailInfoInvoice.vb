@@ -272,7 +272,7 @@ Public Class DetailInfoInvoice
             ' An item whose seq no longer matches its position would overwrite a different item.
             Dim seq As Integer = CInt(Me.detailList.GetKey(detail.GetDetailSeq() - 1))
             Me.detailList.Item(seq) = detail.Clone()
-        Catch exp As ArgumentNullException
+        Catch exp As ArgumentOutOfRangeException
             Throw New BusinessException(Util.Resource.UIMessageResource.GetInstance() _
                      .GetUIMessage("WKB029").GetMessage, New System.Exception)
         Catch exp As BusinessException
@@ -291,7 +291,7 @@ Public Class DetailInfoInvoice
             ' non-addition items.
             Dim seq As Integer = CInt(Me.detailList.GetKey(detail.GetDetailSeq() - 1))
             Me.detailList.Item(seq) = detail.Clone()
-        Catch exp As ArgumentNullException
+        Catch exp As ArgumentOutOfRangeException
             Throw New BusinessException(Util.Resource.UIMessageResource.GetInstance() _
                      .GetUIMessage("WKB029").GetMessage, New System.Exception)
         Catch exp As BusinessException

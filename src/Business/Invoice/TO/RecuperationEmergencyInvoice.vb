@@ -133,7 +133,7 @@ Namespace Business.Invoice.TO
             Try
                 ' 通番をインデックスに変換し、オブジェクトを置き換える 
                 detailList.SetByIndex(detail.GetSeqNo - 1, CType(detail.Clone, RecuperationEmergencyDetail))
-            Catch ex As ArgumentNullException
+            Catch ex As ArgumentOutOfRangeException
                 Throw New BusinessException(Util.Resource.UIMessageResource.GetInstance.GetUIMessage("EKB001").GetMessage, ex)
             End Try
         End Sub

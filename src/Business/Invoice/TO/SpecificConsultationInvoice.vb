@@ -100,7 +100,7 @@ Namespace Business.Invoice.TO
                 ' slot in the ordering.
                 Dim key As Integer = CInt(Me.specificList.GetKey(specific.GetSeqNo - 1))
                 Me.specificList.Item(key) = specific.Clone
-            Catch ex As System.ArgumentNullException
+            Catch ex As System.ArgumentOutOfRangeException
                 Throw New BusinessException(UIMessageResource.GetInstance().GetUIMessage("EKB001").GetMessage, ex)
             End Try
         End Sub
