@@ -108,6 +108,24 @@ Public Class NestedTotalTests
         Assert.Equal({1140, 1140}, inv.GetDetailList().Cast(Of DetailInfo)().Select(Function(d) d.GetUnitPrice()))
         ' Satellite kinds share one price group "9999".
         Assert.Equal(650L, inv.GetTotal("A2").GetSubTotalInfo("A29999").GetUnitsLimitAmountManagement())
+
+        ' A line of a lower item resets the price to its own: item 1110 has only the 0 of 131012.
+        Dim lower As DetailInfo = Line("A2", "1110", 100, 90, 0, "131012")
+        lower.SetRecapitulationSatellite("1")
+        inv.AddDetail(lower, basic, True)
+        inv.CalcDetail(basic)
+        Assert.Equal({0, 0, 0}, inv.GetDetailList().Cast(Of DetailInfo)().Select(Function(d) d.GetUnitPrice()))
+    End Sub
+
+    <Fact>
+    Public Sub AnAFLineIsPricedByItsInsurerOrZeroWithoutAPriceRow()
+        ' The user's own AF row has payroll type 70, so the office's area type 6 price 11.12 applies.
+        Dim basic As BasicInfo = NewBasic(NewUser(), "28")
+        Dim inv As New DetailInfoInvoice()
+        inv.AddDetail(Line("AF", "1111", 400, 90), basic, True)
+        inv.AddDetail(Line("AF", "1112", 250, 90, 0, "131012"), basic, True)
+        inv.CalcDetail(basic)
+        Assert.Equal({1112, 0}, inv.GetDetailList().Cast(Of DetailInfo)().Select(Function(d) d.GetUnitPrice()))
     End Sub
 
     ''' <summary>

@@ -3048,7 +3048,7 @@ JumpCase:
                                 areaMaster.SetUnitPrice(unitPriceAF)
                             End If
 
-                            Return areaMaster.GetUnitPrice()
+                            If areaMaster IsNot Nothing Then Return areaMaster.GetUnitPrice()
 
                         Case Else
                             Return ControlMaster.ServiceUnitPriceMaster.GetInstance() _
@@ -4086,8 +4086,7 @@ JumpCase:
     Private Sub StDetailFormate(ByVal basic As BasicInfo)
         ' The nested styles 03, 14, 27 and 28 only. Each item first gets its area unit price. Then
         ' every item of a kind that has a satellite item is given one common unitPrice for that
-        ' kind, seeded from the first item of the kind and raised by a later item that has the
-        ' lowest item code seen so far and a higher price.
+        ' kind: the highest price among the items of the kind's lowest item code.
         If basic.GetStyleNo().Equals("03") OrElse _
             basic.GetStyleNo().Equals("14") OrElse _
             basic.GetStyleNo().Equals("27") OrElse basic.GetStyleNo().Equals("28") Then
@@ -4127,6 +4126,7 @@ JumpCase:
                                 sicVal = detail.GetServiceItemCode()
                             ElseIf detail.GetServiceItemCode() < sicVal Then
                                 sicVal = detail.GetServiceItemCode()
+                                unitPrice = detail.GetUnitPrice()
                             Else
                                 If detail.GetServiceItemCode().Equals(sicVal) AndAlso _
                                     unitPrice < detail.GetUnitPrice() Then
