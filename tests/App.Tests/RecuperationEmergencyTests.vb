@@ -80,6 +80,10 @@ Public Class RecuperationEmergencyTests
         Assert.Equal(20, recInv.GetTotalHouseCallDays())  ' 6 + 4 + 10
         Assert.Equal(10S, CType(recInv.GetDetailList()(2), RecuperationEmergencyDetail).GetHouseCallDays())
 
+        ' a page got from the invoice is a copy down to its wound names
+        first.SetWoundName("骨折", 1)
+        Assert.Equal("", recInv.GetDetail(1).GetWoundName(1))
+
         ' a page whose seq is past the end
         moved.SetSeqNo(4)
         Assert.Equal("更新する情報が存在しません。", Assert.Throws(Of Business.BusinessException)(Sub() recInv.UpdateDetail(moved)).Message)   ' EKB001

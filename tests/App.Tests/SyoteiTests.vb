@@ -67,6 +67,11 @@ Public Class SyoteiTests
         Assert.Equal(5, syoInv.GetTotalHouseCallDays())   ' 1 + 4
         Assert.Equal(2, syoInv.GetTotalHospitalDays())    ' 1 + 1
         Assert.Equal(3S, syoInv.AddDetail(New RecuperationEmergencySyoteiDetail))
+
+        ' the stored page keeps its own other-facility wound names
+        Dim copy = syoInv.GetDetail(1)
+        copy.SetSyoteiWoundName("骨折", 1)
+        Assert.Equal("", syoInv.GetDetail(1).GetSyoteiWoundName(1))
     End Sub
 
 End Class

@@ -229,13 +229,16 @@ Namespace Business.Invoice.TO
         End Function
 
         ''' <summary>コピーを作成する</summary>
-        Public Function Clone() As Object Implements System.ICloneable.Clone
+        Public Overridable Function Clone() As Object Implements System.ICloneable.Clone
 
-            ' MemberwiseClone copies the array references, so the copy shares woundName, startDate
-            ' and recapitulation with the original. A SetWoundName, SetStartDate or
-            ' SetRecapitulation on either changes both; seqNo, days and names stay separate. The
-            ' runtime type is kept, so a RecuperationEmergencySyoteiDetail clones as one.
-            Return Me.MemberwiseClone
+            ' MemberwiseClone copies the array references, so woundName, startDate and
+            ' recapitulation are then copied, and a Set call on either object is not seen by the
+            ' other. The runtime type is kept, so a RecuperationEmergencySyoteiDetail clones as one.
+            Dim copy As RecuperationEmergencyDetail = CType(Me.MemberwiseClone, RecuperationEmergencyDetail)
+            copy.woundName = CType(Me.woundName.Clone, String())
+            copy.startDate = CType(Me.startDate.Clone, String())
+            copy.recapitulation = CType(Me.recapitulation.Clone, String())
+            Return copy
         End Function
 
     End Class

@@ -52,8 +52,6 @@ Namespace Business.Invoice.TO
         ''' <param name="no"><c>SyoteiDetailInfo</c>で定義されている</param>
         ''' <remarks>傷病院日数計</remarks>
         Public Sub SetSyoteiWoundName(ByVal SyoteiWoundName As String, ByVal no As Short)
-            ' Clone shares this array between copies, so a value set here shows in every copy made
-            ' from the same object.
             Me.SyoteiWoundName(no) = SyoteiWoundName
         End Sub
 
@@ -155,6 +153,15 @@ Namespace Business.Invoice.TO
             ' Field 17 uses ToCSV here instead of ToEndCSV, because nine more fields follow. Only
             ' field 22 ends the record.
             Return recuperationEmergencyDetailString.ToString()
+        End Function
+
+        ''' <summary>コピーを作成する</summary>
+        Public Overrides Function Clone() As Object
+            ' The base copy, with its own copies of the two Syotei arrays.
+            Dim copy As RecuperationEmergencySyoteiDetail = CType(MyBase.Clone, RecuperationEmergencySyoteiDetail)
+            copy.SyoteiWoundName = CType(Me.SyoteiWoundName.Clone, String())
+            copy.SyoteistartDate = CType(Me.SyoteistartDate.Clone, String())
+            Return copy
         End Function
 
     End Class

@@ -215,9 +215,13 @@ Namespace Business.Invoice.TO
         ''' </summary>
         ''' <remarks></remarks>
         Public Function Clone() As Object Implements System.ICloneable.Clone
-            ' MemberwiseClone shares the three arrays with the source, so a setter called on the
-            ' clone changes the original's values too.
-            Return Me.MemberwiseClone()
+            ' MemberwiseClone copies the array references, so each of the three arrays is copied
+            ' afterwards to give the clone its own.
+            Dim copy As SpecificImprisonedPerson = CType(Me.MemberwiseClone(), SpecificImprisonedPerson)
+            copy.publicExpenseLoadAmountTotal = CType(Me.publicExpenseLoadAmountTotal.Clone(), Long())
+            copy.publicExpenseAmountClaimed = CType(Me.publicExpenseAmountClaimed.Clone(), Long())
+            copy.personLoadMonthlySum = CType(Me.personLoadMonthlySum.Clone(), Long())
+            Return copy
         End Function
 
     End Class
