@@ -661,8 +661,10 @@ Namespace Solratra.Zalvaria.Jigyosyo.Business.Invoice.TO
 					' コンサル受託 入所者を除くサービス利用の場合
 					If tradingVolume = 2 Then
 						sb.Append(CSVUtil.ToCSVZero(tradingVolumePublicExpenseAmountClaimed(i)))
-					Else
+					ElseIf tradingVolume = 3 Then
 						sb.Append(CSVUtil.ToCSVZero(tradingVolumeConsultationPublicExpenseAmountClaimed(i)))
+					Else
+						sb.Append(CSVUtil.ToCSVZero(0))
 					End If
 
 					' Only the very last column of the line goes through ToEndCSVZero. Every
