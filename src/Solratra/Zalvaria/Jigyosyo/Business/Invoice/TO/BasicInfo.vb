@@ -76,7 +76,7 @@ Namespace Solratra.Zalvaria.Jigyosyo.Business.Invoice.TO
 
                 '利用者の要介護状況を取得する
                 'オープン渡り処理が未確定のためとりあえず取得した月末時点のデータを設定
-                careState = Me.user.GetUserCareStateByEndOfMonth(serviceYmm)
+                careState = If(Me.user.GetUserCareStateByEndOfMonth(serviceYmm), New UserCareState("", "", ""))
 
                 '生命保険単独以外の場合
                 If Not user.IsLifeInsurance() Then

@@ -260,7 +260,7 @@ Namespace Solratra.Zalvaria.Jigyosyo.Business.Invoice.TO
         ''' </summary>
         ''' <returns>クローン</returns>
         ''' <remarks></remarks>
-        Public Function Clone() As Object Implements System.ICloneable.Clone
+        Public Overridable Function Clone() As Object Implements System.ICloneable.Clone
             ' MemberwiseClone gives a new object, and the woundName, startDate and recapitulation
             ' arrays are then copied, so a Set call that writes one of those arrays on either
             ' object is not seen by the other. seqNo and the scalar fields are independent too.

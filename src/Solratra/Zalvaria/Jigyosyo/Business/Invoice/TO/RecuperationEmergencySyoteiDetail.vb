@@ -142,6 +142,15 @@ Namespace Solratra.Zalvaria.Jigyosyo.Business.Invoice.TO
 
         End Function
 
+        ''' <summary>コピーを作成する</summary>
+        Public Overrides Function Clone() As Object
+            ' The base copy, with its own copies of the two Syotei arrays.
+            Dim copy As RecuperationEmergencySyoteiDetail = CType(MyBase.Clone(), RecuperationEmergencySyoteiDetail)
+            copy.SyoteiWoundName = CType(Me.SyoteiWoundName.Clone(), String())
+            copy.SyoteistartDate = CType(Me.SyoteistartDate.Clone(), String())
+            Return copy
+        End Function
+
     End Class
 
 End Namespace

@@ -97,10 +97,10 @@ Namespace Solratra.Zalvaria.Jigyosyo.Business.Invoice.TO
         Public Sub UpdateDetail(ByVal detail As RecuperationEmergencySyoteiDetail) Implements IRecuperationEmergencySyoteiInvoice.UpdateDetail
             Try
                 ' The detail's seqNo picks the position (seqNo − 1), and the stored key stays the
-                ' same. A seqNo outside 1..Count raises ArgumentOutOfRangeException, which is not
-                ' translated.
+                ' same. A seqNo outside 1..Count raises ArgumentOutOfRangeException, which becomes
+                ' BSN001.
                 detailList.SetByIndex(detail.GetSeqNo() - 1, detail.Clone())
-            Catch e As ArgumentNullException
+            Catch e As ArgumentOutOfRangeException
                 Throw New BusinessException(ErrorMessageResource.GetInstance().GetMessage("BSN001"), e)
             End Try
 

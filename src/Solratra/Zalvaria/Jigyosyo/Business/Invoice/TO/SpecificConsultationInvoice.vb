@@ -73,11 +73,11 @@ Namespace Solratra.Zalvaria.Jigyosyo.Business.Invoice.TO
         Public Sub UpdateConsultation(ByVal specific As SpecificConsultation) Implements ISpecificConsultationInvoice.UpdateConsultation
             Try
                 ' Looks up the key at the seqNo position and replaces that entry, keeping its key.
-                ' A position outside the list raises ArgumentOutOfRangeException, which is not
-                ' translated.
+                ' A position outside the list raises ArgumentOutOfRangeException, which becomes
+                ' BSN001.
                 Dim key As Integer = CInt(specificList.GetKey(specific.GetSeqNo() - 1))
                 specificList.Item(key) = specific.Clone
-            Catch e As ArgumentNullException
+            Catch e As ArgumentOutOfRangeException
                 Throw New BusinessException(ErrorMessageResource.GetInstance().GetMessage("BSN001"), e)
             End Try
         End Sub
