@@ -72,6 +72,8 @@ Public Class SyoteiTests
         Dim copy = syoInv.GetDetail(1)
         copy.SetSyoteiWoundName("骨折", 1)
         Assert.Equal("", syoInv.GetDetail(1).GetSyoteiWoundName(1))
+        copy.SetSeqNo(4)
+        Assert.Equal("更新する情報が存在しません。", Assert.Throws(Of Business.BusinessException)(Sub() syoInv.UpdateDetail(copy)).Message)   ' EKB001
     End Sub
 
 End Class
