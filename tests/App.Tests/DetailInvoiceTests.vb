@@ -146,7 +146,7 @@ Public Class DetailInvoiceTests
 
     <Fact>
     Public Sub OnlyTheLendingReductionLineMayBeNegativeOnKind17()
-        ' S6 (left): the always-true kind test in CheckUnitage refuses a plain kind-17 line with
+        ' The always-true kind test in CheckUnitage refuses a plain kind-17 line with
         ' WKB035; with AndAlso the same line would still fail, as WKB038 (units -100 < slot 0).
         Dim basic As BasicInfo = NewBasic(NewUser())
         Dim inv As New DetailInfoInvoice()

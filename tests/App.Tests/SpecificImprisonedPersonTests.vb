@@ -79,7 +79,7 @@ Public Class SpecificImprisonedPersonTests
 
     <Fact>
     Public Sub StoredDetailKeepsItsServiceKind()
-        ' S7: a preventive (69) item stays 69 once stored and listed
+        ' a preventive (69) item stays 69 once stored and listed
         Dim inv As New SpecificImprisonedPersonInvoice
         Dim d As SpecificImprisonedPersonDetail = NewItem("5111", 1445, 300, "")
         d.SetServiceKindCode("69")
