@@ -228,8 +228,8 @@ Namespace Business.Invoice.TO
             ' a copy of the entry carrying the summed insurer claim and user share of all entries
             ' sharing the key's first two characters; the stored entries are left as they were.
             If totalList.Count <> 0 Then
-                Dim tempUnitageTotalInfo As New TotalInfo
-                Dim returnFoodCostTotalInfo As New TotalInfo
+                Dim kindSumTotalInfo As New TotalInfo
+                Dim soTotalInfo As TotalInfo
 
                 If totalList(totalInfoGroupKey) Is Nothing Then
                     Return Nothing
@@ -238,19 +238,19 @@ Namespace Business.Invoice.TO
 
                     For Each listKey As String In totalList.Keys
                         If listKey.Substring(0, 2) = totalInfoGroupKey.Substring(0, 2) Then
-                            tempUnitageTotalInfo.SetInsuranceAmountClaimed(CType(totalList(listKey), TotalInfo).GetInsuranceAmountClaimed() + tempUnitageTotalInfo.GetInsuranceAmountClaimed())
-                            tempUnitageTotalInfo.SetInsuranceUserWeightedAmount(CType(totalList(listKey), TotalInfo).GetInsuranceUserWeightedAmount() + tempUnitageTotalInfo.GetInsuranceUserWeightedAmount())
+                            kindSumTotalInfo.SetInsuranceAmountClaimed(CType(totalList(listKey), TotalInfo).GetInsuranceAmountClaimed() + kindSumTotalInfo.GetInsuranceAmountClaimed())
+                            kindSumTotalInfo.SetInsuranceUserWeightedAmount(CType(totalList(listKey), TotalInfo).GetInsuranceUserWeightedAmount() + kindSumTotalInfo.GetInsuranceUserWeightedAmount())
                         End If
                     Next
 
                     '総合事業
-                    returnFoodCostTotalInfo = CType(CType(totalList(totalInfoGroupKey), TotalInfo).Clone(), TotalInfo)
+                    soTotalInfo = CType(CType(totalList(totalInfoGroupKey), TotalInfo).Clone(), TotalInfo)
 
-                    returnFoodCostTotalInfo.SetInsuranceAmountClaimed(tempUnitageTotalInfo.GetInsuranceAmountClaimed)
+                    soTotalInfo.SetInsuranceAmountClaimed(kindSumTotalInfo.GetInsuranceAmountClaimed)
 
-                    returnFoodCostTotalInfo.SetInsuranceUserWeightedAmount(tempUnitageTotalInfo.GetInsuranceUserWeightedAmount)
+                    soTotalInfo.SetInsuranceUserWeightedAmount(kindSumTotalInfo.GetInsuranceUserWeightedAmount)
 
-                    Return returnFoodCostTotalInfo
+                    Return soTotalInfo
 
                 End If
             Else
