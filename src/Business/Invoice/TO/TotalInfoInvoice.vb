@@ -69,16 +69,13 @@ Namespace Business.Invoice.TO
             ' matching entry must already be stored; a missing key leaves the lookup empty and the
             ' merge fails.
             Try
-                Dim unitagePower As Long
-                Dim peunitagePower As Long
+                Dim kindLimitUnitage As Long
+                Dim kindTotalUnitage As Long
                 Dim keyList As ArrayList
                 Dim sokey As String
-                Dim updatedTotal As New TotalInfo
+                Dim updatedTotal As TotalInfo
 
-                Dim updatedPeTotal As New TotalInfo
-                Dim sensorUnitagePower As Long
-                Dim sensorPeunitagePower As Long
-                Dim offUnitagePower As Long
+                Dim offUnitage As Long
 
                 Dim temttl As TotalInfo
                 Dim temttlkey As String
@@ -98,7 +95,7 @@ Namespace Business.Invoice.TO
                     'ﾃﾞｨｸｼｮﾅﾘから現在行われている総合事業のキー（サービス種類コード）を取り出した後、
                     'キーリストにかえす
                     For Each key As String In totalList.Keys
-                        keyList.Add(key.ToString())
+                        keyList.Add(key)
                     Next
 
                     temttlkey = JutokuInfoProcessor.GetSecondGroupKeyTotalInfo(total)
@@ -124,33 +121,32 @@ Namespace Business.Invoice.TO
                     ' kind-wide figures. Example: entries with 300 and 200 limit-managed units
                     ' both end with 500. Each entry's off units also grow by the incoming off
                     ' units.
-                    unitagePower = 0
-                    peunitagePower = 0
-                    sensorUnitagePower = total.GetUnitsLimitAmountManagementOff()
+                    kindLimitUnitage = 0
+                    kindTotalUnitage = 0
+                    offUnitage = total.GetUnitsLimitAmountManagementOff()
 
                     For i As Integer = 0 To keyList.Count - 1
                         ' Keys are compared on their first two characters, so every key in the
                         ' table must be at least two characters long.
                         If keyList(i).ToString.Substring(0, 2).Equals(total.GetServiceKindCode()) Then
-                            unitagePower = unitagePower + CType(totalList(keyList(i).ToString()), TotalInfo).GetUnitsLimitAmountManagement()
-                            peunitagePower = peunitagePower + CType(totalList(keyList(i).ToString()), TotalInfo).GetTotalUnitage()
+                            kindLimitUnitage = kindLimitUnitage + CType(totalList(keyList(i).ToString()), TotalInfo).GetUnitsLimitAmountManagement()
+                            kindTotalUnitage = kindTotalUnitage + CType(totalList(keyList(i).ToString()), TotalInfo).GetTotalUnitage()
                         End If
                     Next
 
                     For i As Integer = 0 To keyList.Count - 1
                         If keyList(i).ToString.Substring(0, 2).Equals(total.GetServiceKindCode()) Then
-                            CType(totalList(keyList(i).ToString()), TotalInfo).SetUnitsLimitAmountManagement(unitagePower)
-                            CType(totalList(keyList(i).ToString()), TotalInfo).SetUnitsLimitAmountManagementOff(sensorUnitagePower + CType(totalList(keyList(i).ToString()), TotalInfo).GetUnitsLimitAmountManagementOff)
-                            CType(totalList(keyList(i).ToString()), TotalInfo).SetTotalUnitage(peunitagePower)
+                            CType(totalList(keyList(i).ToString()), TotalInfo).SetUnitsLimitAmountManagement(kindLimitUnitage)
+                            CType(totalList(keyList(i).ToString()), TotalInfo).SetUnitsLimitAmountManagementOff(offUnitage + CType(totalList(keyList(i).ToString()), TotalInfo).GetUnitsLimitAmountManagementOff)
+                            CType(totalList(keyList(i).ToString()), TotalInfo).SetTotalUnitage(kindTotalUnitage)
                         End If
                     Next
                 Else
                     '総合事業から呼び出されたときは，2つのｻｰﾋﾞｽ種類内容は別と考えるため，キー+内容
                     For Each key As String In totalList.Keys
-                        keyList.Add(key.ToString())
+                        keyList.Add(key)
                     Next
 
-                    sokey = String.Empty
                     ' Other kinds use the second-group key. When the incoming total's off units
                     ' are nonzero, they are merged instead of its limit-managed units.
                     sokey = JutokuInfoProcessor.GetSecondGroupKeyTotalInfo(total)
@@ -182,9 +178,9 @@ Namespace Business.Invoice.TO
                     updatedTotal.SetTotalUnitage(total.GetTotalUnitage + updatedTotal.GetTotalUnitage)
                     updatedTotal.SetSatellite(total.GetSatellite)
 
-                    sensorUnitagePower = 0
-                    sensorPeunitagePower = 0
-                    offUnitagePower = total.GetUnitsLimitAmountManagementOff()
+                    kindLimitUnitage = 0
+                    kindTotalUnitage = 0
+                    offUnitage = total.GetUnitsLimitAmountManagementOff()
                     ' Kind-wide sums are taken and spread only when the incoming total has no off
                     ' units. Otherwise each other entry of the kind has its own off units raised by
                     ' the incoming ones; the matched entry has them from the merge above.
@@ -192,8 +188,8 @@ Namespace Business.Invoice.TO
                         If keyList(i).ToString.Substring(0, 2).Equals(total.GetServiceKindCode()) _
                         AndAlso total.GetUnitsLimitAmountManagementOff = 0 Then
 
-                            sensorUnitagePower = sensorUnitagePower + CType(totalList(keyList(i).ToString()), TotalInfo).GetUnitsLimitAmountManagement()
-                            sensorPeunitagePower = sensorPeunitagePower + CType(totalList(keyList(i).ToString()), TotalInfo).GetTotalUnitage()
+                            kindLimitUnitage = kindLimitUnitage + CType(totalList(keyList(i).ToString()), TotalInfo).GetUnitsLimitAmountManagement()
+                            kindTotalUnitage = kindTotalUnitage + CType(totalList(keyList(i).ToString()), TotalInfo).GetTotalUnitage()
                         End If
                     Next
 
@@ -201,10 +197,10 @@ Namespace Business.Invoice.TO
                         If keyList(i).ToString.Substring(0, 2).Equals(total.GetServiceKindCode()) Then
 
                             If total.GetUnitsLimitAmountManagementOff() = 0 Then
-                                CType(totalList(keyList(i).ToString()), TotalInfo).SetTotalUnitage(sensorPeunitagePower)
-                                CType(totalList(keyList(i).ToString()), TotalInfo).SetUnitsLimitAmountManagement(sensorUnitagePower)
+                                CType(totalList(keyList(i).ToString()), TotalInfo).SetTotalUnitage(kindTotalUnitage)
+                                CType(totalList(keyList(i).ToString()), TotalInfo).SetUnitsLimitAmountManagement(kindLimitUnitage)
                             ElseIf Not keyList(i).ToString().Equals(sokey) Then
-                                CType(totalList(keyList(i).ToString()), TotalInfo).SetUnitsLimitAmountManagementOff(offUnitagePower + CType(totalList(keyList(i).ToString()), TotalInfo).GetUnitsLimitAmountManagementOff)
+                                CType(totalList(keyList(i).ToString()), TotalInfo).SetUnitsLimitAmountManagementOff(offUnitage + CType(totalList(keyList(i).ToString()), TotalInfo).GetUnitsLimitAmountManagementOff)
                             End If
                         End If
                     Next
