@@ -673,7 +673,7 @@ Namespace Business.Invoice.TO
             Dim peUnitPrice(DetailInfo.PublicExpenseMaxCount) As Long
             Dim peUserWeightedAmount(DetailInfo.PublicExpenseMaxCount) As Long
 
-            Dim clone As JutokuInfoProcessor = New JutokuInfoProcessor()
+            Dim processor As JutokuInfoProcessor = New JutokuInfoProcessor()
             Dim calc As TotalInfo = CType(total.Clone(), TotalInfo)
             calc.SetCalcStatus(TotalInfo.CalcNormal)
 
@@ -951,10 +951,10 @@ Namespace Business.Invoice.TO
                 Else
                     '第2グループの計ごとに請求額を計算する
 
-                    Dim totalInfolists As ArrayList = clone.GetAllSecondGroupTotalInfoList(total)
+                    Dim totalInfolists As ArrayList = processor.GetAllSecondGroupTotalInfoList(total)
 
                     For Each secondGroupTotal As TotalInfo In totalInfolists
-                        Dim tmpPeUnitPrice As Decimal = clone.GetUserWeightedAmount(secondGroupTotal)
+                        Dim tmpPeUnitPrice As Decimal = processor.GetUserWeightedAmount(secondGroupTotal)
                         secondGroupTotal.SetOneUnitPrice(tmpPeUnitPrice)
                         secondGroupTotal.SetOneUserWeightedAmount(tmpPeUnitPrice)
                     Next
@@ -1018,7 +1018,7 @@ Namespace Business.Invoice.TO
 
                         subCalc.SetSummaryPattern(total.GetSummaryPattern)
 
-                        clone.UnitsLimitAmountOver(subCalc, total, total.GetPlanUnits, salableUnitage)
+                        processor.UnitsLimitAmountOver(subCalc, total, total.GetPlanUnits, salableUnitage)
 
                         subCalc.SetServiceDays(total.GetServiceDays)
 
@@ -1509,15 +1509,15 @@ Namespace Business.Invoice.TO
                     If Not imprisonedList Is Nothing Then
                         Dim basicPublicExpenseList As IList = basic.GetBasicPublicExpenseList()
                         ' 生活保護か？
-                        Dim isGenerationProtection As Boolean = False
-                        Dim generationProtectionTotal As Long = 0
+                        Dim isPublicAssistance As Boolean = False
+                        Dim publicAssistanceTotal As Long = 0
                         Dim specificUserWeightedTotal As Long = 0
                         ' 生活保護であれば、生活保護への減免について計算する。
                         For Each tmpBasicPublicExpense As BasicPublicExpense In basicPublicExpenseList
                             ' Law number 12 or 25 on any public expense limits the specific
                             ' reduction to the item set below; one match is enough.
                             If tmpBasicPublicExpense.GetLawNo().Equals("12") OrElse tmpBasicPublicExpense.GetLawNo().Equals("25") Then
-                                isGenerationProtection = True
+                                isPublicAssistance = True
                                 Exit For
                             End If
                         Next
@@ -1530,7 +1530,7 @@ Namespace Business.Invoice.TO
                         ' reduction is computed from a subset.
                         reduction.SetSpecificUserWeightedTotal(specificUserWeightedTotal)
                         ' 特定対象者への減免対象分があれば、計算する。
-                        If isGenerationProtection Then
+                        If isPublicAssistance Then
                             For Each imprisoned As SpecificImprisonedPersonDetail In imprisonedList
                                 ' In that case only items whose fourth code character is 1, 2 or 3
                                 ' and whose third character is not 1 count. Item codes must have
@@ -1539,11 +1539,11 @@ Namespace Business.Invoice.TO
                                     If imprisoned.GetServiceItemCode().Substring(3, 1).Equals("1") _
                                     OrElse imprisoned.GetServiceItemCode().Substring(3, 1).Equals("2") _
                                     OrElse imprisoned.GetServiceItemCode().Substring(3, 1).Equals("3") Then
-                                        generationProtectionTotal = generationProtectionTotal + imprisoned.GetUserWeightedAmount()
+                                        publicAssistanceTotal = publicAssistanceTotal + imprisoned.GetUserWeightedAmount()
                                     End If
                                 End If
                             Next
-                            reduction.SetSpecificAmountReduction(Math.Floor(generationProtectionTotal * reduction.GetReductionRate() / 1000))
+                            reduction.SetSpecificAmountReduction(Math.Floor(publicAssistanceTotal * reduction.GetReductionRate() / 1000))
                         Else
                             reduction.SetSpecificAmountReduction(Math.Floor(reduction.GetSpecificUserWeightedTotal() * reduction.GetReductionRate() / 1000))
                         End If
@@ -1597,8 +1597,8 @@ Namespace Business.Invoice.TO
             'オーバーした単位数
             Dim overUnitCount As Long = planUnits - unitsLimitAmountManagement
 
-            Dim clone As JutokuInfoProcessor = New JutokuInfoProcessor()
-            Dim totalInfoList As IList = clone.GetAllSecondGroupTotalInfoList(serviceKindTotalInfo)
+            Dim processor As JutokuInfoProcessor = New JutokuInfoProcessor()
+            Dim totalInfoList As IList = processor.GetAllSecondGroupTotalInfoList(serviceKindTotalInfo)
 
             '明細を平均利用者単価の大きい順に並び替える
             Dim detailList As IList = serviceKindTotalInfo.GetDetail() _
@@ -1973,9 +1973,9 @@ Namespace Business.Invoice.TO
             Dim unitsLimitAmountManagement As Long = 0
             Dim unitsLimitAmountManagementOff As Long = 0
 
-            Dim clone As JutokuInfoProcessor = New JutokuInfoProcessor()
+            Dim processor As JutokuInfoProcessor = New JutokuInfoProcessor()
 
-            Dim oneGroupTotalInfoList As IList = clone.GetAllSecondGroupTotalInfoList(serviceKindTotalInfo)
+            Dim oneGroupTotalInfoList As IList = processor.GetAllSecondGroupTotalInfoList(serviceKindTotalInfo)
             For Each total As TotalInfo In oneGroupTotalInfoList
                 If Not "1".Equals(total.GetSummaryPattern()) AndAlso total.GetServiceKindCode.Equals(serviceKind) Then
                     '詳細データ集計
