@@ -58,9 +58,9 @@ Namespace Business.Invoice
         ''' <remarks></remarks>
         Public Shared Function GetSecondGroupKeyTotalInfo(ByVal detail As DetailInfo, ByVal isSatelliteService As Boolean) As String
             Dim groupKey As String = String.Empty
-            Dim groupBenefitRate As String = detail.GetUnitPrice.ToString
+            Dim groupUnitPrice As String = detail.GetUnitPrice.ToString
             If isSatelliteService Then
-                groupBenefitRate = SATELLITE_UNIT_PRICE
+                groupUnitPrice = SATELLITE_UNIT_PRICE
             End If
             If detail.GetServiceKindCode.Equals("81") Then
                 Return detail.GetServiceKindCode
@@ -68,7 +68,7 @@ Namespace Business.Invoice
                 ' Kind, price and benefit rate are joined with no separator. Example: "11", 1000
                 ' and 90 give "11100090". Kind "81" again uses the code alone, so it has one
                 ' second group per first group.
-                groupKey = detail.GetServiceKindCode + groupBenefitRate + detail.GetBenefitRate.ToString()
+                groupKey = detail.GetServiceKindCode + groupUnitPrice + detail.GetBenefitRate.ToString()
                 Return groupKey
             End If
         End Function
@@ -79,9 +79,9 @@ Namespace Business.Invoice
         ''' <remarks></remarks>
         Public Shared Function GetSecondGroupKeyTotalInfo(ByVal total As TotalInfo) As String
             Dim groupKey As String = String.Empty
-            Dim groupBenefitRate As String = total.GetUnitPrice.ToString
+            Dim groupUnitPrice As String = total.GetUnitPrice.ToString
             If total.GetSatellite Then
-                groupBenefitRate = SATELLITE_UNIT_PRICE
+                groupUnitPrice = SATELLITE_UNIT_PRICE
             End If
             If total.GetServiceKindCode.Equals("81") Then
                 Return total.GetServiceKindCode
@@ -89,7 +89,7 @@ Namespace Business.Invoice
                 ' Must stay in step with the detail overload above, since
                 ' RestoreSecondGroupTotalInfo finds by this key the entry that BuildTotalInfo
                 ' stored under the detail key.
-                groupKey = total.GetServiceKindCode + groupBenefitRate + total.GetBenefitRate.ToString()
+                groupKey = total.GetServiceKindCode + groupUnitPrice + total.GetBenefitRate.ToString()
                 Return groupKey
             End If
         End Function

@@ -678,16 +678,16 @@ Public Class BasicInfo : Implements ICloneable
     ''' </summary>
     Public Sub SetOldMeasure(ByVal oldMeasure As String)
 
-        Dim UTO As Ledger.MUser.TO.UserService = user.GetUserService()
+        Dim userService As Ledger.MUser.TO.UserService = user.GetUserService()
         ' Only "2" sets the old-measure flag; any other value clears it.
         If oldMeasure.Equals("2") = True Then
-            UTO.SetOldMeasure(True)
+            userService.SetOldMeasure(True)
         Else
-            UTO.SetOldMeasure(False)
+            userService.SetOldMeasure(False)
         End If
         ' The service object is written back to the held user so that GetOldMeasure sees the
         ' change.
-        user.SetUserService(UTO)
+        user.SetUserService(userService)
 
     End Sub
 
