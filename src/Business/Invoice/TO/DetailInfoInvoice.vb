@@ -991,7 +991,7 @@ Public Class DetailInfoInvoice
 
                         If Not publicExpense Is Nothing Then
 
-                            For p As Short = 1 To 3
+                            For p As Short = 1 To DetailInfo.PublicExpenseMaxCount
 
                                 If Not basic.GetBasicPublicExpense(p) Is Nothing Then
                                     If publicExpense.GetLawNo = basic.GetBasicPublicExpense(p).GetLawNo AndAlso _
@@ -3678,7 +3678,7 @@ JumpCase:
         ' unitage and indexes 1 to 3 the public expense slots.
         Try
             '0:単位数、1～3:公費単位数
-            Dim unitageHT(3) As Hashtable
+            Dim unitageHT(DetailInfo.PublicExpenseMaxCount) As Hashtable
 
             For i As Integer = 0 To unitageHT.Length - 1
                 unitageHT(i) = New Hashtable

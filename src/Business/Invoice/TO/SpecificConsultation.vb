@@ -247,7 +247,7 @@ Namespace Business.Invoice.TO
             '一部負担金等合計
             sb.Append(CSVUtil.ToCSV(String.Empty))
             '公費負担医療の内訳
-            For i As Short = 1 To 3
+            For i As Short = 1 To DetailInfo.PublicExpenseMaxCount
                 '件数
                 sb.Append(CSVUtil.ToCSVZero(Me.publicExpenseCount(i)))
                 '費用額
@@ -296,7 +296,7 @@ Namespace Business.Invoice.TO
             '一部負担金等合計
             sb.Append(CSVUtil.ToCSVZero(total))
             '公費負担医療の内訳
-            For i As Short = 1 To 3
+            For i As Short = 1 To DetailInfo.PublicExpenseMaxCount
                 '件数
                 sb.Append(CSVUtil.ToCSVZero(Me.publicExpenseCount(i)))
                 '費用額

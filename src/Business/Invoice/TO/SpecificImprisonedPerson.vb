@@ -193,7 +193,7 @@ Namespace Business.Invoice.TO
                 '給付額
                 sb.Append(CSVUtil.ToCSVZero(Me.publicExpenseAmountClaimed(i)))
                 '年月額一部負担金1-4
-                If i = 3 Then
+                If i = DetailInfo.PublicExpenseMaxCount Then
                     ' For i below 3, each programme writes its load amount, claimed amount and
                     ' monthly sum; at i = 3 the loop stops before the monthly sum. Example when
                     ' PublicExpenseMaxCount is 3: the loop writes 3 + 3 + 2 fields, and the

@@ -9,8 +9,6 @@ Namespace Business.Invoice.TO
         ''' <summary>
         ''' Codes for tradingVolume: 1 fills only the recuperation traffic columns, 2 only the
         ''' consultation ones, and 3 fills both from their own Recuperation and Consultation fields.
-        ''' GetCSVData compares against the literals 1, 2 and 3 rather than these constants, so a
-        ''' changed value here must be changed there too.
         ''' </summary>
         Public Const TradingVolumeRecuperation As Short = 1
         Public Const TradingVolumeConsultation As Short = 2
@@ -275,12 +273,11 @@ Namespace Business.Invoice.TO
             Return costAmountTotal
         End Function
         Public Function GetUserWeightedAmountTotal() As Long
-            ' Own co-payment plus fund slots 1 to 3 only. Slot 0 and any slot above 3 are left out
-            ' even though GetCSVData loops to PublicExpenseMaxCount. For example, 1000 plus slots
-            ' of 200, 0 and 50 gives 1250.
+            ' Own co-payment plus fund slots 1 to PublicExpenseMaxCount; slot 0 is left out. For
+            ' example, 1000 plus slots of 200, 0 and 50 gives 1250.
             Dim ans As Long = 0
             ans = ans + userWeightedAmount
-            For no As Short = 1 To 3
+            For no As Short = 1 To DetailInfo.PublicExpenseMaxCount
                 ans = ans + publicExpenseUserWeightedAmount(no)
             Next
             Return (ans)
@@ -311,10 +308,10 @@ Namespace Business.Invoice.TO
 
         Public Function GetImprisonedUserWeightedAmountTotal() As Long
             ' Same sum for the imprisoned figures: own co-payment plus imprisoned fund slots 1 to
-            ' 3.
+            ' PublicExpenseMaxCount.
             Dim ans As Long = 0
             ans = ans + imprisonedUserWeightedAmount
-            For no As Short = 1 To 3
+            For no As Short = 1 To DetailInfo.PublicExpenseMaxCount
                 ans = ans + imprisonedPublicExpenseUserWeightedAmount(no)
             Next
             Return (ans)
@@ -349,9 +346,10 @@ Namespace Business.Invoice.TO
         ''' </summary>
         Public Function GetTradingVolumeUserWeightedAmountTotal() As Long
             Dim ans As Long = 0
-            ' Traffic co-payment plus traffic fund slots 1 to 3, with slot 0 left out.
+            ' Traffic co-payment plus traffic fund slots 1 to PublicExpenseMaxCount, with slot 0 left
+            ' out.
             ans = ans + tradingVolumeUserWeightedAmount
-            For no As Short = 1 To 3
+            For no As Short = 1 To DetailInfo.PublicExpenseMaxCount
                 ans = ans + tradingVolumePublicExpensePersonUserWeightedAmount(no)
             Next
             Return (ans)
@@ -437,9 +435,9 @@ Namespace Business.Invoice.TO
         ''' </summary>
         Public Function GetTradingVolumeRecuperationUserWeightedAmountTotal() As Long
             Dim ans As Long = 0
-            ' Recuperation co-payment plus recuperation fund slots 1 to 3.
+            ' Recuperation co-payment plus recuperation fund slots 1 to PublicExpenseMaxCount.
             ans = ans + tradingVolumeRecuperationUserWeightedAmount
-            For no As Short = 1 To 3
+            For no As Short = 1 To DetailInfo.PublicExpenseMaxCount
                 ans = ans + tradingVolumeRecuperationPublicExpensePersonUserWeightedAmount(no)
             Next
             Return (ans)
@@ -510,9 +508,9 @@ Namespace Business.Invoice.TO
         ''' </summary>
         Public Function GetTradingVolumeConsultationUserWeightedAmountTotal() As Long
             Dim ans As Long = 0
-            ' Consultation co-payment plus consultation fund slots 1 to 3.
+            ' Consultation co-payment plus consultation fund slots 1 to PublicExpenseMaxCount.
             ans = ans + tradingVolumeConsultationUserWeightedAmount
-            For no As Short = 1 To 3
+            For no As Short = 1 To DetailInfo.PublicExpenseMaxCount
                 ans = ans + tradingVolumeConsultationPublicExpensePersonUserWeightedAmount(no)
             Next
             Return (ans)
@@ -572,9 +570,9 @@ Namespace Business.Invoice.TO
             Else
                 ' Recuperation traffic column. With tradingVolume 1 the single traffic amount goes
                 ' here, and with 3 the separate recuperation amount does.
-                If tradingVolume = 1 Then
+                If tradingVolume = TradingVolumeRecuperation Then
                     sb.Append(Util.CSVUtil.ToCSVZero(tradingVolumeAmountClaimed))
-                ElseIf tradingVolume = 3 Then
+                ElseIf tradingVolume = TradingVolumeRecuperationAndConsultation Then
                     sb.Append(Util.CSVUtil.ToCSVZero(tradingVolumeRecuperationAmountClaimed))
                 Else
                     sb.Append(Util.CSVUtil.ToCSVZero(0))
@@ -582,9 +580,9 @@ Namespace Business.Invoice.TO
 
                 ' Consultation traffic column, mirroring the one above: 2 takes the single traffic
                 ' amount and 3 the separate consultation amount.
-                If tradingVolume = 2 Then
+                If tradingVolume = TradingVolumeConsultation Then
                     sb.Append(Util.CSVUtil.ToCSVZero(tradingVolumeAmountClaimed))
-                ElseIf tradingVolume = 3 Then
+                ElseIf tradingVolume = TradingVolumeRecuperationAndConsultation Then
                     sb.Append(Util.CSVUtil.ToCSVZero(tradingVolumeConsultationAmountClaimed))
                 Else
                     sb.Append(Util.CSVUtil.ToCSVZero(0))
@@ -642,18 +640,18 @@ Namespace Business.Invoice.TO
 
                 Else
                     '交通量
-                    If tradingVolume = 1 Then
+                    If tradingVolume = TradingVolumeRecuperation Then
                         ' The per-fund recuperation traffic amount uses the same 1 and 3 rule as
                         ' the top recuperation column.
                         sb.Append(Util.CSVUtil.ToCSVZero(tradingVolumePublicExpenseAmountClaimed(no)))
-                    ElseIf tradingVolume = 3 Then
+                    ElseIf tradingVolume = TradingVolumeRecuperationAndConsultation Then
                         sb.Append(Util.CSVUtil.ToCSVZero(tradingVolumeRecuperationPublicExpenseAmountClaimed(no)))
                     Else
                         sb.Append(Util.CSVUtil.ToCSVZero(0))
                     End If
-                    If tradingVolume = 2 Then
+                    If tradingVolume = TradingVolumeConsultation Then
                         sb.Append(Util.CSVUtil.ToCSVZero(tradingVolumePublicExpenseAmountClaimed(no)))
-                    ElseIf tradingVolume = 3 Then
+                    ElseIf tradingVolume = TradingVolumeRecuperationAndConsultation Then
                         sb.Append(Util.CSVUtil.ToCSVZero(tradingVolumeConsultationPublicExpenseAmountClaimed(no)))
                     Else
                         sb.Append(Util.CSVUtil.ToCSVZero(0))

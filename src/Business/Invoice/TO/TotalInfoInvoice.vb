@@ -1783,7 +1783,7 @@ Namespace Business.Invoice.TO
                         If overflowUnitCount < 0 Then
                             microTotalInfo.SetPublicExpenseUnitPrice(microTotalInfo.GetPublicExpenseUnitPrice(1) + serviceItem.GetMinusUnitage(), 1)
                         Else
-                            For i As Integer = 1 To 3
+                            For i As Integer = 1 To DetailInfo.PublicExpenseMaxCount
                                 microTotalInfo.SetPublicExpenseUnitPrice(microTotalInfo.GetPublicExpenseUnitPrice(i) + serviceItem.GetPublicExpenseServiceUnitage(i), i)
                             Next
                         End If
@@ -1826,12 +1826,12 @@ Namespace Business.Invoice.TO
             ' The insurer claim is what the given total leaves after the three slot claims and the
             ' user share. Slot claims are added to the existing values, while the user share and
             ' insurer claim replace theirs.
-            Dim peClaimed(3) As Long
+            Dim peClaimed(DetailInfo.PublicExpenseMaxCount) As Long
             Dim peAllClaimed As Long
             Dim riyoushaClaimed As Long
             Dim insuranceClaimed As Long
 
-            For i As Integer = 1 To 3
+            For i As Integer = 1 To DetailInfo.PublicExpenseMaxCount
                 peClaimed(i) = GetPeAmountClaimed(summaryPattern, overflowUnitCount, totalObj, serviceKindCode, CType(i, Short))
             Next
 
