@@ -264,13 +264,13 @@ Public Class BasicInfo : Implements ICloneable
     ''' 保険加入開始日
     ''' </summary>
     Public Function GetUserInsuranceStartYmd() As String
-        Return CStr(careState.GetStartDate())
+        Return careState.GetStartDate()
     End Function
     ''' <summary>
     ''' 保険加入終了日
     ''' </summary>
     Public Function GetUserInsuranceEndYmd() As String
-        Return CStr(careState.GetEndDate())
+        Return careState.GetEndDate()
     End Function
 
     ''' <summary>

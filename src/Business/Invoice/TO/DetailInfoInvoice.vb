@@ -3012,7 +3012,7 @@ JumpCase:
         ' read, so StDetailFormate can pass an empty TotalInfo. Other styles match the total's
         ' kind.
         Dim serviceGroup As IList = OfficeLedger.GetInstance().GetLoginOffice().GetOfficeServices(basic.GetServiceYmm, basic.GetStyleNo)
-        Dim areaMaster As New AreaPriceMaster
+        Dim areaMaster As AreaPriceMaster
 
         For Each office As OfficeService In serviceGroup
 
@@ -3708,7 +3708,7 @@ JumpCase:
             'サービス種類の並び替え
             Dim serviceKindList As New ArrayList
             For Each serviceKindCode As String In unitageHT(0).Keys
-                serviceKindList.Add(serviceKindCode.ToString())
+                serviceKindList.Add(serviceKindCode)
             Next
             ' Kinds are sorted so that, when several fail, the message names the lowest code.
             serviceKindList.Sort()

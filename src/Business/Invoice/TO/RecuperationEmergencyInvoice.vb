@@ -99,7 +99,7 @@ Namespace Business.Invoice.TO
                     Dim detailKey As Short = CShort(detailList.GetKey(sortIndex - 1))
                     ' The last key plus 1 is larger than every key present, so SortedList.Add
                     ' never meets a duplicate and the new row sorts last.
-                    key = CType(detailKey + 1S, Short)
+                    key = detailKey + 1S
 
                 End If
 

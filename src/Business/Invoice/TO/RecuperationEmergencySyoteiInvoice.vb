@@ -101,7 +101,7 @@ Namespace Business.Invoice.TO
                     Dim detailKey As Short = CShort(detailList.GetKey(sortIndex - 1))
                     ' The last key plus 1 exceeds every key present, so Add never hits a duplicate
                     ' and the new row sorts last.
-                    key = CType(detailKey + 1S, Short)
+                    key = detailKey + 1S
 
                 End If
 

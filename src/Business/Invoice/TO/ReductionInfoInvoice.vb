@@ -88,7 +88,7 @@ Namespace Business.Invoice.TO
         Public Function GetReductionServiceList() As IList Implements IReductionInfoInvoice.GetReductionServiceList
             Dim list As New ArrayList
             For Each key As String In Me.reductionList.Keys
-                list.Add(key.ToString)
+                list.Add(key)
             Next
             list.Sort()
             Return list

@@ -323,7 +323,7 @@ Namespace Business.Invoice.TO
         Private Function GetKeyList() As IList
             Dim keyList As New ArrayList
             For Each key As String In imprisonedList.Keys
-                keyList.Add(key.ToString)
+                keyList.Add(key)
             Next
             keyList.Sort()
             Return keyList

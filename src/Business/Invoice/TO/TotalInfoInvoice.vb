@@ -626,7 +626,7 @@ Namespace Business.Invoice.TO
             ' changes to the table.
             Dim list As ArrayList = New ArrayList()
             For Each key As String In totalList.Keys
-                list.Add(key.ToString())
+                list.Add(key)
             Next
             list.Sort()
             Return list
@@ -1026,7 +1026,6 @@ Namespace Business.Invoice.TO
 
                         subCalc.SetFoodCostUserWeightedTotal(total.GetFoodCostUserWeightedTotal)
 
-                        Dim simpleServiceInfoList As New ArrayList
                         '所定外減算
                         syoguksnCount = 0
                         ' Adjustment units are added only to groups whose unit price and benefit
@@ -1078,12 +1077,6 @@ Namespace Business.Invoice.TO
                         '保険のパターン取得
 
                         Dim insurancePattern As String = CheckInsurancePattern(totalUnitage, peUnitPrice(1), peUnitPrice(2), peUnitPrice(3))
-
-                        Dim serviceCount As Integer = subCalc.GetServiceCount
-
-                        Dim insureCode As String = subCalc.GetSSHokensyaCD
-
-                        Dim insuranceNo As String = basic.GetUser().GetInsuranceNo
 
                         ' Public-expense units and both patterns are recomputed per group before
                         ' this call, so each group is split on its own pattern.
@@ -1585,7 +1578,6 @@ Namespace Business.Invoice.TO
             Dim unitsLimitAmountManagement As Long = serviceKindTotalInfo.GetUnitsLimitAmountManagement()
             Dim planUnits As Long = serviceKindTotalInfo.GetPlanUnits()
             Dim summaryPattern As String = serviceKindTotalInfo.GetSummaryPattern()
-            Dim expenseList As New ArrayList
 
             Dim userWeightedAmount As Long = 0
             Dim serviceDays As Short = serviceKindTotalInfo.GetServiceDays()
@@ -2212,10 +2204,7 @@ Namespace Business.Invoice.TO
                 Dim serviceUnit As Long = serviceKindTotalInfo.GetPlanUnits
                 Dim unitUpperLimitCost As Long = serviceKindTotalInfo.GetUnitsLimitAmountManagement
                 Dim overUnitCount As Long = unitUpperLimitCost - serviceUnit
-                Dim expenseMessage(0) As String
                 Dim groupTotal As TotalInfo
-
-                expenseMessage(0) = "明細情報"
 
                 'サマリーパターン単位合計
 
