@@ -237,7 +237,6 @@ Namespace Business.Invoice
             '別系統とぼける
             If Not DirectCast(detail.GetCareService(), Business.Master.TO.Service).GetTerminalCareSystem().Equals("2") Then
                 '別系統とぼけるの場合
-                'テスト2-A005
                 secondGroupTotal.SetTaminaru(False)
                 If Not detail.GetServiceKindCode.Equals("13") OrElse
                     Not DirectCast(detail.GetCareService(), Business.Master.TO.Service).GetCalcUnit().Equals("03") Then

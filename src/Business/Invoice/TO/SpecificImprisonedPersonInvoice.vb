@@ -176,8 +176,6 @@ Namespace Business.Invoice.TO
                 specific.SetUserWeightedAmountTotal( _
                     specific.GetUserWeightedAmountTotal + detail.GetUserWeightedAmount)
 
-                ' 2011/09/26 既存バグ対応
-                ' ↓---
                 For publicExpenseNo As Short = 1 To DetailInfo.PublicExpenseMaxCount
 
                     ' Fund amounts are summed per slot. For example, fund 1 amounts of 1200 and
@@ -194,7 +192,6 @@ Namespace Business.Invoice.TO
                     specific.SetPersonLoadMonthlySum _
                        (0, publicExpenseNo)
                 Next
-                '↑---
             Next
             ' SetImprisonedPerson stores a clone, while the caller receives the uncloned object.
             SetImprisonedPerson(specific)
