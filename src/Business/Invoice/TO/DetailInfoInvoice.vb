@@ -270,8 +270,8 @@ Public Class DetailInfoInvoice
 
             ' The seq picks the position, and the key found at that position is the one replaced.
             ' An item whose seq no longer matches its position would overwrite a different item.
-            Dim seq As Integer = CInt(Me.detailList.GetKey(detail.GetDetailSeq() - 1))
-            Me.detailList.Item(seq) = detail.Clone()
+            Dim key As Integer = CInt(Me.detailList.GetKey(detail.GetDetailSeq() - 1))
+            Me.detailList.Item(key) = detail.Clone()
         Catch exp As ArgumentOutOfRangeException
             Throw New BusinessException(Util.Resource.UIMessageResource.GetInstance() _
                      .GetUIMessage("WKB029").GetMessage, New System.Exception)
@@ -289,8 +289,8 @@ Public Class DetailInfoInvoice
         Try
             ' Same write-back as UpdateDetail, but with no checks at all, including for
             ' non-addition items.
-            Dim seq As Integer = CInt(Me.detailList.GetKey(detail.GetDetailSeq() - 1))
-            Me.detailList.Item(seq) = detail.Clone()
+            Dim key As Integer = CInt(Me.detailList.GetKey(detail.GetDetailSeq() - 1))
+            Me.detailList.Item(key) = detail.Clone()
         Catch exp As ArgumentOutOfRangeException
             Throw New BusinessException(Util.Resource.UIMessageResource.GetInstance() _
                      .GetUIMessage("WKB029").GetMessage, New System.Exception)
@@ -3014,37 +3014,37 @@ JumpCase:
         Dim serviceGroup As IList = OfficeLedger.GetInstance().GetLoginOffice().GetOfficeServices(basic.GetServiceYmm, basic.GetStyleNo)
         Dim areaMaster As AreaPriceMaster
 
-        For Each office As OfficeService In serviceGroup
+        For Each officeService As OfficeService In serviceGroup
 
             Select Case basic.GetStyleNo()
                 Case "03", "14", "27", "28"
 
-                    If Not office.GetServiceKindCode.Equals(detail.GetServiceKindCode()) Then
+                    If Not officeService.GetServiceKindCode.Equals(detail.GetServiceKindCode()) Then
                         Continue For
                     End If
 
-                    Select Case office.GetServiceKindCode
+                    Select Case officeService.GetServiceKindCode
                         Case "A2", "A3", "A4", "A6", "A7", "A8", "A9", "AA", "AB", "AC", "AD", "AE"
 
                             ' These kinds are priced by insurer number and user address, not by
                             ' the office area type.
                             areaMaster = ServiceMaster.GetInstance().GetAreaPriceMaster(basic.GetInsuranceNo, _
-                                        detail.GetUserAddress, office.GetServiceKindCode, basic.GetServiceYmm)
+                                        detail.GetUserAddress, officeService.GetServiceKindCode, basic.GetServiceYmm)
 
                             Return areaMaster.GetUnitPrice()
 
                         Case "AF"
 
-                            Dim loginOfficeService As OfficeService = OfficeLedger.GetInstance().GetLoginOffice.GetOfficeService(office.GetServiceKindCode(), basic.GetServiceYmm)
+                            Dim loginOfficeService As OfficeService = OfficeLedger.GetInstance().GetLoginOffice.GetOfficeService(officeService.GetServiceKindCode(), basic.GetServiceYmm)
 
                             areaMaster = ServiceMaster.GetInstance() _
                                 .GetAFAreaPriceMaster(basic.GetInsuranceNo, detail.GetUserAddress, _
-                                                      office.GetServiceKindCode(), basic.GetServiceYmm, loginOfficeService.GetAreaType)
+                                                      officeService.GetServiceKindCode(), basic.GetServiceYmm, loginOfficeService.GetAreaType)
 
                             ' For AF, a payroll type code of 70 replaces the address-based price
                             ' with the area type price of the login office.
                             If areaMaster IsNot Nothing AndAlso "70".Equals(areaMaster.GetPayrollTypeCode()) Then
-                                Dim unitPriceAF As Integer = ControlMaster.ServiceUnitPriceMaster.GetInstance().GetAreaUnitPrice(office.GetServiceKindCode(), loginOfficeService.GetAreaType(), basic.GetServiceYmm())
+                                Dim unitPriceAF As Integer = ControlMaster.ServiceUnitPriceMaster.GetInstance().GetAreaUnitPrice(officeService.GetServiceKindCode(), loginOfficeService.GetAreaType(), basic.GetServiceYmm())
                                 areaMaster.SetUnitPrice(unitPriceAF)
                             End If
 
@@ -3053,14 +3053,14 @@ JumpCase:
                         Case Else
                             Return ControlMaster.ServiceUnitPriceMaster.GetInstance() _
                                 .GetAreaUnitPrice(detail.GetServiceKindCode(), _
-                                                  office.GetAreaType(), _
+                                                  officeService.GetAreaType(), _
                                                   basic.GetServiceYmm)
                     End Select
 
                 Case Else
 
-                    If office.GetServiceKindCode.Equals(total.GetServiceKindCode()) Then
-                        Return ControlMaster.ServiceUnitPriceMaster.GetInstance().GetAreaUnitPrice(total.GetServiceKindCode(), office.GetAreaType(), _
+                    If officeService.GetServiceKindCode.Equals(total.GetServiceKindCode()) Then
+                        Return ControlMaster.ServiceUnitPriceMaster.GetInstance().GetAreaUnitPrice(total.GetServiceKindCode(), officeService.GetAreaType(), _
                                     basic.GetServiceYmm())
                     End If
             End Select
@@ -4294,16 +4294,16 @@ JumpCase:
                 If basic.GetLawNo(i).Equals(String.Empty) Then
                     Return
                 End If
-                Dim publicUnit As Integer = 0
+                Dim publicExpenseCountSum As Integer = 0
                 For j As Integer = 0 To Me.detailList.Count - 1
                     Dim detail As DetailInfo = CType(Me.detailList.GetByIndex(j), DetailInfo)
                     ' Only positive counts are summed, so a negative entry cannot cancel another
                     ' item's count.
                     If detail.GetPublicExpenseCount(i) > 0 Then
-                        publicUnit += detail.GetPublicExpenseCount(i)
+                        publicExpenseCountSum += detail.GetPublicExpenseCount(i)
                     End If
                 Next
-                If publicUnit <= 0 Then
+                If publicExpenseCountSum <= 0 Then
                     Throw New InvoiceException( _
                     Util.Resource.UIMessageResource.GetInstance() _
                     .GetUIMessage("WKB072", New String() {i.ToString()}).GetMessage(), New System.Exception)
