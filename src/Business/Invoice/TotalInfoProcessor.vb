@@ -57,7 +57,6 @@ Namespace Business.Invoice
         ''' <param name="isSatelliteService"></param>
         ''' <remarks></remarks>
         Public Shared Function GetSecondGroupKeyTotalInfo(ByVal detail As DetailInfo, ByVal isSatelliteService As Boolean) As String
-            Dim groupKey As String = String.Empty
             Dim groupUnitPrice As String = detail.GetUnitPrice.ToString
             If isSatelliteService Then
                 groupUnitPrice = SATELLITE_UNIT_PRICE
@@ -68,8 +67,7 @@ Namespace Business.Invoice
                 ' Kind, price and benefit rate are joined with no separator. Example: "11", 1000
                 ' and 90 give "11100090". Kind "81" again uses the code alone, so it has one
                 ' second group per first group.
-                groupKey = detail.GetServiceKindCode + groupUnitPrice + detail.GetBenefitRate.ToString()
-                Return groupKey
+                Return detail.GetServiceKindCode + groupUnitPrice + detail.GetBenefitRate.ToString()
             End If
         End Function
         ''' <summary>
@@ -78,7 +76,6 @@ Namespace Business.Invoice
         ''' <param name="total"></param>
         ''' <remarks></remarks>
         Public Shared Function GetSecondGroupKeyTotalInfo(ByVal total As TotalInfo) As String
-            Dim groupKey As String = String.Empty
             Dim groupUnitPrice As String = total.GetUnitPrice.ToString
             If total.GetSatellite Then
                 groupUnitPrice = SATELLITE_UNIT_PRICE
@@ -89,8 +86,7 @@ Namespace Business.Invoice
                 ' Must stay in step with the detail overload above, since
                 ' RestoreSecondGroupTotalInfo finds by this key the entry that BuildTotalInfo
                 ' stored under the detail key.
-                groupKey = total.GetServiceKindCode + groupUnitPrice + total.GetBenefitRate.ToString()
-                Return groupKey
+                Return total.GetServiceKindCode + groupUnitPrice + total.GetBenefitRate.ToString()
             End If
         End Function
 
