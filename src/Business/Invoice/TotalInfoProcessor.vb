@@ -425,7 +425,7 @@ Namespace Business.Invoice
                 End If
                 '単位数/日数
                 If serviceKindObj.GetDaysPattern.Equals("1") Then
-                    targetTotalData.SetServiceDays(CShort(targetTotalData.GetServiceDays + totalCare.GetServiceDays))
+                    targetTotalData.SetServiceDays(targetTotalData.GetServiceDays + totalCare.GetServiceDays)
                 ElseIf serviceKindObj.GetDaysPattern.Equals("2") Then
                     targetTotalData.SetServiceDays(totalCare.GetServiceDays)
                 End If
@@ -433,9 +433,9 @@ Namespace Business.Invoice
                 targetTotalData.SetUnitsLimitAmountManagement(totalCare.GetUnitsLimitAmountManagement + targetTotalData.GetUnitsLimitAmountManagement)
                 targetTotalData.SetUnitsLimitAmountManagementOff(totalCare.GetUnitsLimitAmountManagementOff + targetTotalData.GetUnitsLimitAmountManagementOff)
                 ' Only public expense slots 1 to 3 are summed here.
-                targetTotalData.SetPublicExpenseCount(CShort(totalCare.GetPublicExpenseCount(1) + targetTotalData.GetPublicExpenseCount(1)), 1)
-                targetTotalData.SetPublicExpenseCount(CShort(totalCare.GetPublicExpenseCount(2) + targetTotalData.GetPublicExpenseCount(2)), 2)
-                targetTotalData.SetPublicExpenseCount(CShort(totalCare.GetPublicExpenseCount(3) + targetTotalData.GetPublicExpenseCount(3)), 3)
+                targetTotalData.SetPublicExpenseCount(totalCare.GetPublicExpenseCount(1) + targetTotalData.GetPublicExpenseCount(1), 1)
+                targetTotalData.SetPublicExpenseCount(totalCare.GetPublicExpenseCount(2) + targetTotalData.GetPublicExpenseCount(2), 2)
+                targetTotalData.SetPublicExpenseCount(totalCare.GetPublicExpenseCount(3) + targetTotalData.GetPublicExpenseCount(3), 3)
                 targetTotalData.SetPublicExpenseUnitPrice(totalCare.GetPublicExpenseUnitPrice(1) + targetTotalData.GetPublicExpenseUnitPrice(1), 1)
                 targetTotalData.SetPublicExpenseUnitPrice(totalCare.GetPublicExpenseUnitPrice(2) + targetTotalData.GetPublicExpenseUnitPrice(2), 2)
                 targetTotalData.SetPublicExpenseUnitPrice(totalCare.GetPublicExpenseUnitPrice(3) + targetTotalData.GetPublicExpenseUnitPrice(3), 3)
@@ -552,7 +552,7 @@ Namespace Business.Invoice
             targetTotalInfo.SetUserWeightedAmount(targetTotalInfo.GetUserWeightedAmount + sourceTotalInfo.GetUserWeightedAmount)
 
             For index As Short = 1 To DetailInfo.PublicExpenseMaxCount
-                targetTotalInfo.SetPublicExpenseCount(CShort(targetTotalInfo.GetPublicExpenseCount(index) + sourceTotalInfo.GetPublicExpenseCount(index)), index)
+                targetTotalInfo.SetPublicExpenseCount(targetTotalInfo.GetPublicExpenseCount(index) + sourceTotalInfo.GetPublicExpenseCount(index), index)
 
                 targetTotalInfo.SetPublicExpenseUnitPrice(targetTotalInfo.GetPublicExpenseUnitPrice(index) + sourceTotalInfo.GetPublicExpenseUnitPrice(index), index)
                 targetTotalInfo.SetPublicExpenseAmountClaimed(targetTotalInfo.GetPublicExpenseAmountClaimed(index) + sourceTotalInfo.GetPublicExpenseAmountClaimed(index), index)

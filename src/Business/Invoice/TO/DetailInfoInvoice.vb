@@ -1183,9 +1183,9 @@ Public Class DetailInfoInvoice
                             'サービス提供日数を集約する
                             If serviceKindObj.GetDaysPattern().Equals("1") AndAlso _
                                detail.GetCareService.GetControlConfiguration.GetServiceDayType().Equals("2") Then
-                                ' Only items whose service day type is 2 add their count. CShort
-                                ' raises OverflowException if the running sum passes 32767.
-                                total.SetServiceDays(CShort(total.GetServiceDays() + detail.GetServiceCount))
+                                ' Only items whose service day type is 2 add their count. The Short
+                                ' sum raises OverflowException if it passes 32767.
+                                total.SetServiceDays(total.GetServiceDays() + detail.GetServiceCount)
                             End If
 
                             '-----計算-----
@@ -3580,7 +3580,7 @@ JumpCase:
             publicDays = 0
             For i As Short = 1 To DetailInfo.PublicExpenseMaxCount
                 If basic.GetLawNo(i).Equals("12") OrElse basic.GetLawNo(i).Equals("54") Then
-                    publicDays = CShort(publicDays + detail.GetPublicExpenseCount(i))
+                    publicDays = publicDays + detail.GetPublicExpenseCount(i)
                 End If
             Next
 
@@ -4168,11 +4168,11 @@ JumpCase:
             ' days only for calc unit 02. Other styles follow the days pattern as the flat path in
             ' CalcDetail does.
             If "02".Equals(DirectCast(detail.GetCareService(), Service).GetCalcUnit()) Then
-                totalData.SetServiceDays(CShort(totalData.GetServiceDays() + detail.GetServiceCount()))
+                totalData.SetServiceDays(totalData.GetServiceDays() + detail.GetServiceCount())
             End If
         ElseIf serviceKindObj.GetDaysPattern().Equals("1") _
                 AndAlso detail.GetCareService.GetControlConfiguration.GetServiceDayType.Equals("2") Then
-            totalData.SetServiceDays(CShort(totalData.GetServiceDays() + detail.GetServiceCount))
+            totalData.SetServiceDays(totalData.GetServiceDays() + detail.GetServiceCount)
         End If
 
         'サマリパターンごとの集約
@@ -4198,16 +4198,16 @@ JumpCase:
         totalData.SetUserWeightedAmount(totalData.GetUserWeightedAmount() + CDec(detail.GetUserCost()))
 
         '公費日数の集約
-        totalData.SetPublicExpenseCount(CShort(totalData.GetPublicExpenseCount(1) _
-            + detail.GetPublicExpenseCount(1)), 1)
+        totalData.SetPublicExpenseCount(totalData.GetPublicExpenseCount(1) _
+            + detail.GetPublicExpenseCount(1), 1)
         ' Counts are narrowed to Short, so sums above 32767 raise OverflowException.
-        totalData.SetPublicExpenseCount(CShort(totalData.GetPublicExpenseCount(2) _
-            + detail.GetPublicExpenseCount(2)), 2)
-        totalData.SetPublicExpenseCount(CShort(totalData.GetPublicExpenseCount(3) _
-            + detail.GetPublicExpenseCount(3)), 3)
+        totalData.SetPublicExpenseCount(totalData.GetPublicExpenseCount(2) _
+            + detail.GetPublicExpenseCount(2), 2)
+        totalData.SetPublicExpenseCount(totalData.GetPublicExpenseCount(3) _
+            + detail.GetPublicExpenseCount(3), 3)
 
         'サービス回数の集約
-        totalData.SetServiceCount(CShort(totalData.GetServiceCount() + detail.GetServiceCount()))
+        totalData.SetServiceCount(totalData.GetServiceCount() + detail.GetServiceCount())
 
         totalData.AddDetail(detail)
 

@@ -73,8 +73,7 @@ Namespace Business.Invoice.TO
 
         Public Function GetReductionList() As IList Implements IReductionInfoInvoice.GetReductionList
             Dim list As IList = New ArrayList
-            Dim sort As IList = GetReductionServiceList()
-            For Each key As String In sort
+            For Each key As String In GetReductionServiceList()
                 Dim reduction As ReductionInfo = DirectCast(reductionList.Item(key), ReductionInfo).Clone
                 list.Add(reduction)
             Next
