@@ -365,9 +365,8 @@ Namespace Business.Invoice.TO
             ' not already stored, so the first one wins.
             Try
 
-                Dim cancelTotalInfo As New TotalInfo
-                Dim afterTotalInfo As New TotalInfo
-                Dim hashTotalList As New Hashtable
+                Dim cancelTotalInfo As TotalInfo
+                Dim kindSumTotalInfo As New TotalInfo
 
                 ' A total absent from the list gives -1 and never clears the table.
                 Dim index As Integer = totalList.IndexOf(total)
@@ -387,10 +386,10 @@ Namespace Business.Invoice.TO
                         '同じサービス種類コードの計を合算する
                         For Each rowKey As String In Me.totalList.Keys
                             If rowKey.Substring(0, 2) = total.GetServiceKindCode.Substring(0, 2) Then
-                                afterTotalInfo.SetTotalUnitage(CType(Me.totalList(rowKey), TotalInfo).GetTotalUnitage + afterTotalInfo.GetTotalUnitage)
-                                afterTotalInfo.SetOneUnitsLimitAmountManagement(CType(Me.totalList(rowKey), TotalInfo).GetOneUnitsLimitAmountManagement + afterTotalInfo.GetOneUnitsLimitAmountManagement)
-                                afterTotalInfo.SetInsuranceAmountClaimed(CType(Me.totalList(rowKey), TotalInfo).GetInsuranceAmountClaimed + afterTotalInfo.GetInsuranceAmountClaimed)
-                                afterTotalInfo.SetInsuranceUserWeightedAmount(CType(Me.totalList(rowKey), TotalInfo).GetInsuranceUserWeightedAmount + afterTotalInfo.GetInsuranceUserWeightedAmount)
+                                kindSumTotalInfo.SetTotalUnitage(CType(Me.totalList(rowKey), TotalInfo).GetTotalUnitage + kindSumTotalInfo.GetTotalUnitage)
+                                kindSumTotalInfo.SetOneUnitsLimitAmountManagement(CType(Me.totalList(rowKey), TotalInfo).GetOneUnitsLimitAmountManagement + kindSumTotalInfo.GetOneUnitsLimitAmountManagement)
+                                kindSumTotalInfo.SetInsuranceAmountClaimed(CType(Me.totalList(rowKey), TotalInfo).GetInsuranceAmountClaimed + kindSumTotalInfo.GetInsuranceAmountClaimed)
+                                kindSumTotalInfo.SetInsuranceUserWeightedAmount(CType(Me.totalList(rowKey), TotalInfo).GetInsuranceUserWeightedAmount + kindSumTotalInfo.GetInsuranceUserWeightedAmount)
                             End If
                         Next
 
@@ -401,12 +400,10 @@ Namespace Business.Invoice.TO
 
 
                         If Me.totalList.Contains(cancelTotalInfo.GetServiceKindCode) Then
-                            cancelTotalInfo.SetTotalUnitage(afterTotalInfo.GetTotalUnitage())
-                            cancelTotalInfo.SetUnitsLimitAmountManagement(afterTotalInfo.GetOneUnitsLimitAmountManagement())
-                            cancelTotalInfo.SetInsuranceAmountClaimed(afterTotalInfo.GetInsuranceAmountClaimed())
-                            cancelTotalInfo.SetInsuranceUserWeightedAmount(afterTotalInfo.GetInsuranceUserWeightedAmount())
-
-                            hashTotalList.Add(cancelTotalInfo.GetServiceKindCode, cancelTotalInfo.Clone())
+                            cancelTotalInfo.SetTotalUnitage(kindSumTotalInfo.GetTotalUnitage())
+                            cancelTotalInfo.SetUnitsLimitAmountManagement(kindSumTotalInfo.GetOneUnitsLimitAmountManagement())
+                            cancelTotalInfo.SetInsuranceAmountClaimed(kindSumTotalInfo.GetInsuranceAmountClaimed())
+                            cancelTotalInfo.SetInsuranceUserWeightedAmount(kindSumTotalInfo.GetInsuranceUserWeightedAmount())
 
                             Me.totalList(cancelTotalInfo.GetServiceKindCode) = cancelTotalInfo.Clone()
                         Else
@@ -431,10 +428,10 @@ Namespace Business.Invoice.TO
                         '同じサービス種類コードの計を合算する
                         For Each rowKey As String In Me.totalList.Keys
                             If rowKey.Substring(0, 2) = total.GetServiceKindCode.Substring(0, 2) Then
-                                afterTotalInfo.SetTotalUnitage(CType(Me.totalList(rowKey), TotalInfo).GetTotalUnitage + afterTotalInfo.GetTotalUnitage)
-                                afterTotalInfo.SetUnitsLimitAmountManagement(CType(Me.totalList(rowKey), TotalInfo).GetOneUnitsLimitAmountManagement + afterTotalInfo.GetUnitsLimitAmountManagement)
-                                afterTotalInfo.SetInsuranceAmountClaimed(CType(Me.totalList(rowKey), TotalInfo).GetInsuranceAmountClaimed + afterTotalInfo.GetInsuranceAmountClaimed)
-                                afterTotalInfo.SetInsuranceUserWeightedAmount(CType(Me.totalList(rowKey), TotalInfo).GetInsuranceUserWeightedAmount + afterTotalInfo.GetInsuranceUserWeightedAmount)
+                                kindSumTotalInfo.SetTotalUnitage(CType(Me.totalList(rowKey), TotalInfo).GetTotalUnitage + kindSumTotalInfo.GetTotalUnitage)
+                                kindSumTotalInfo.SetUnitsLimitAmountManagement(CType(Me.totalList(rowKey), TotalInfo).GetOneUnitsLimitAmountManagement + kindSumTotalInfo.GetUnitsLimitAmountManagement)
+                                kindSumTotalInfo.SetInsuranceAmountClaimed(CType(Me.totalList(rowKey), TotalInfo).GetInsuranceAmountClaimed + kindSumTotalInfo.GetInsuranceAmountClaimed)
+                                kindSumTotalInfo.SetInsuranceUserWeightedAmount(CType(Me.totalList(rowKey), TotalInfo).GetInsuranceUserWeightedAmount + kindSumTotalInfo.GetInsuranceUserWeightedAmount)
                             End If
                         Next
 
@@ -445,12 +442,10 @@ Namespace Business.Invoice.TO
 
 
                         If Me.totalList.Contains(cancelTotalInfo.GetServiceKindCode) Then
-                            cancelTotalInfo.SetTotalUnitage(afterTotalInfo.GetTotalUnitage())
-                            cancelTotalInfo.SetUnitsLimitAmountManagement(afterTotalInfo.GetUnitsLimitAmountManagement())
-                            cancelTotalInfo.SetInsuranceAmountClaimed(afterTotalInfo.GetInsuranceAmountClaimed())
-                            cancelTotalInfo.SetInsuranceUserWeightedAmount(afterTotalInfo.GetInsuranceUserWeightedAmount())
-
-                            hashTotalList.Add(cancelTotalInfo.GetServiceKindCode, cancelTotalInfo.Clone())
+                            cancelTotalInfo.SetTotalUnitage(kindSumTotalInfo.GetTotalUnitage())
+                            cancelTotalInfo.SetUnitsLimitAmountManagement(kindSumTotalInfo.GetUnitsLimitAmountManagement())
+                            cancelTotalInfo.SetInsuranceAmountClaimed(kindSumTotalInfo.GetInsuranceAmountClaimed())
+                            cancelTotalInfo.SetInsuranceUserWeightedAmount(kindSumTotalInfo.GetInsuranceUserWeightedAmount())
 
                             Me.totalList(cancelTotalInfo.GetServiceKindCode) = cancelTotalInfo.Clone()
                         Else
