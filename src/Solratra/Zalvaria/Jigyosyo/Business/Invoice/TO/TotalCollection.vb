@@ -648,7 +648,11 @@ Namespace Solratra.Zalvaria.Jigyosyo.Business.Invoice.TO
 					sb.Append(CSVUtil.ToCSV(String.Empty))
 					' リスト上で入所者を含む介護費用請求書（（2-8））の明細書とは別中項目の受託区分などの列を出力
 					' 中項目
-					sb.Append(CSVUtil.ToCSV(String.Empty))
+					If i <> DetailInfo.PublicExpenseMaxCount Then
+						sb.Append(CSVUtil.ToCSV(String.Empty))
+					Else
+						sb.Append(CSVUtil.ToEndCSV(String.Empty))
+					End If
 				Else
 					' リセプション受託 入所者を除くサービス利用の場合
 					If tradingVolume = 1 Then

@@ -825,14 +825,17 @@ Namespace Solratra.Zalvaria.Jigyosyo.Business.Invoice.TO
 
                 If (BasicInfo.isSo(styleNo)) Then
                     '公費分本人負担額
-                    sb.Append(CSVUtil.ToCSV(String.Empty))
+                    If i = DetailInfo.PublicExpenseMaxCount Then
+                        sb.Append(CSVUtil.ToEndCSV(String.Empty))
+                    Else
+                        sb.Append(CSVUtil.ToCSV(String.Empty))
+                    End If
                 Else
                     '公費分本人負担額
                     If i = DetailInfo.PublicExpenseMaxCount Then
                         ' The last field of the line goes through ToEndCSVZero and every other
                         ' field through ToCSVZero or ToCSV. Keep this the final Append if columns
-                        ' are added. In the isSo branch the final column is written with ToCSV
-                        ' instead.
+                        ' are added. The isSo branch ends the line with ToEndCSV in the same way.
                         sb.Append(CSVUtil.ToEndCSVZero(publicExpenseTradingVolumeUserWeightedAmount(i)))
                     Else
                         sb.Append(CSVUtil.ToCSVZero(publicExpenseTradingVolumeUserWeightedAmount(i)))
